@@ -115,10 +115,10 @@ namespace Samples.Atom
 				{
 					AtomFeed feed = AtomFeed.Load(this.lbURL.Items[i].Value);
 					AtomFeed10 f1=null;
-					if(feed.Version == AtomVersion.VERSION03)
+					if(feed.Version == AtomVersion.Atom03)
 					{
 						AtomFeed03 f = (AtomFeed03)feed;
-						f1 = f.Convert(AtomVersion.VERSION10);
+						f1 = f.Convert(AtomVersion.Atom10);
 					}
 					else
 					{

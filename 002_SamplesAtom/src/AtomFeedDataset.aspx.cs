@@ -308,6 +308,8 @@ namespace Samples.Atom
 					//Assigns link element values to Atom Entry 1.0
 					atomEntryObject.Links.Add(linkEntryElement);
 
+					//Each entry gets a date object of its own
+					dateElement = new AtomDateConstruct();
 					//Assigns value to dateTime element
 					dateElement.DateTime 
 						= Convert.ToDateTime(
@@ -509,6 +511,8 @@ namespace Samples.Atom
 					//Assigns link element values to Atom Entry 0.3 element
 					atomEntryObject.Links.Add(linkEntryElement);
 					
+					//Each entry gets a date object of its own
+					dateElement = new AtomDateConstruct();
 					//Assigns value to dateTime element
 					dateElement.DateTime 
 						= Convert.ToDateTime(

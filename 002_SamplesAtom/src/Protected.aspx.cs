@@ -1070,7 +1070,7 @@ namespace Samples.Atom
 
             switch(atomFeed.Version)
             {
-               case AtomVersion.AtomFeed03:
+               case AtomVersion.Atom03:
                {
                   dgAtomFeed.DataSource = DisplayFeed03 ((AtomFeed03)atomFeed);
                   dgAtomFeed.DataBind();
@@ -1078,7 +1078,7 @@ namespace Samples.Atom
                   dgEntry.DataBind();
                   break;
                }
-               case AtomVersion.AtomFeed10:
+               case AtomVersion.Atom10:
                {
                   dgAtomFeed.DataSource = DisplayFeed10 ((AtomFeed10)atomFeed);
                   dgAtomFeed.DataBind();
