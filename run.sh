@@ -3,12 +3,13 @@
 #   bash run.sh cs     C# site      http://127.0.0.1:8080/AtomLoad.aspx
 #   bash run.sh vb     VB site      http://127.0.0.1:8081/AtomLoad.aspx
 #   bash run.sh stubs  only the stand-ins: feed host on 127.0.0.1:8082, SQL Server on 127.0.0.1:1433
-# nginx fronts fastcgi-mono-server4 (one FastCGI application per site root) and serves the feed host.
+# nginx fronts fastcgi-mono-server4 (one FastCGI application per site root, on 127.0.0.1:9080 or
+# 9081) and serves the feed host.
 set -euo pipefail
 ROOT=$(cd "$(dirname "$0")" && pwd)
 case "${1:-}" in
-  cs) SITE="$ROOT/002_SamplesAtom/src"; PROJECT="$SITE/SamplesAtom.csproj"; PORT=8080 ;;
-  vb) SITE="$ROOT/003_SamplesSamplesAtom/src"; PROJECT="$SITE/SamplesSamplesAtom.vbproj"; PORT=8081 ;;
+  cs) SITE="$ROOT/002_SamplesAtom/src"; PROJECT="$SITE/SamplesAtom.csproj"; PORT=8080; FASTCGI=9080 ;;
+  vb) SITE="$ROOT/003_SamplesSamplesAtom/src"; PROJECT="$SITE/SamplesSamplesAtom.vbproj"; PORT=8081; FASTCGI=9081 ;;
   stubs) SITE=""; PROJECT="" ;;
   *) echo "usage: bash run.sh cs|vb|stubs" >&2; exit 2 ;;
 esac
@@ -33,7 +34,7 @@ if [ -n "$SITE" ]; then
     root $SITE;
     index AtomLoad.aspx;
     location / {
-      fastcgi_pass unix:$RUN/fastcgi.sock;
+      fastcgi_pass 127.0.0.1:$FASTCGI;
       include /etc/nginx/fastcgi_params;
       fastcgi_param SCRIPT_FILENAME \$document_root\$fastcgi_script_name;
       fastcgi_param PATH_INFO \"\";
@@ -58,7 +59,7 @@ mono "$ROOT/stubs/SqlServer/bin/SqlServerStub.exe" "$ROOT/stubs/SqlServer/feeds.
 PIDS+=($!)
 if [ -n "$SITE" ]; then
   echo "Site on http://127.0.0.1:$PORT/AtomLoad.aspx (feed host on 8082, SQL Server stand-in on 1433); Ctrl-C stops."
-  MONO_IOMAP=all fastcgi-mono-server4 /applications=/:"$SITE" /socket=unix:"$RUN/fastcgi.sock" &
+  MONO_IOMAP=all fastcgi-mono-server4 /applications=/:"$SITE" /socket=tcp:127.0.0.1:$FASTCGI &
 else
   echo "Feed host on http://127.0.0.1:8082/, SQL Server stand-in on 127.0.0.1:1433; Ctrl-C stops."
   sleep infinity &
