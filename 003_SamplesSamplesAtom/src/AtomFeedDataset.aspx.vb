@@ -155,6 +155,8 @@ Public Class AtomFeedDataset : Inherits Page
                 Dim entryLink As New Web20Tools.Feed.Atom.AtomLink
                 entryLink.HRef = New Web20Tools.Feed.FeedUri(dsEntry.Tables(0).Rows(counter).Item("Link").ToString())
                 Entry10.Links.Add(entryLink)
+                'each entry gets a date object of its own
+                fromDate = New Web20Tools.Feed.Atom.AtomDateConstruct
                 fromDate.DateTime = Convert.ToDateTime(dsEntry.Tables(0).Rows(counter).Item("Updated").ToString())
                 Entry10.Updated = fromDate
                 Dim entrysummary As New Web20Tools.Feed.Atom.AtomContentConstruct("summary", dsEntry.Tables(0).Rows(counter).Item("Summary").ToString())
@@ -234,6 +236,8 @@ Public Class AtomFeedDataset : Inherits Page
                 'add the Link To the Link Collection
                 Entry03.Links.Add(entryLink)
                 'add the modified
+                'each entry gets a date object of its own
+                fromDate = New Web20Tools.Feed.Atom.AtomDateConstruct
                 fromDate.DateTime = Convert.ToDateTime(dsEntry.Tables(0).Rows(counter).Item("Updated").ToString())
                 Entry03.Modified = fromDate
                 'add the Issued

@@ -79,12 +79,12 @@ Public Class AtomLoad
                 ddlURL.Enabled = False
             End If
             Select Case myFeed.Version
-                Case AtomVersion.Atom_0_3
+                Case AtomVersion.Atom03
                     dgAtomFeed.DataSource = DisplayFeed03(myFeed)
                     dgAtomFeed.DataBind()
                     dgEntry.DataSource = DisplayEntry03(myFeed)
                     dgEntry.DataBind()
-                Case AtomVersion.Atom_1_0
+                Case AtomVersion.Atom10
                     dgAtomFeed.DataSource = DisplayFeed10(myFeed)
                     dgAtomFeed.DataBind()
                     dgEntry.DataSource = DisplayEntry10(myFeed)
@@ -211,14 +211,14 @@ Public Class AtomLoad
             insertDataRow("Link", "", "")
             insertDataRow("", "Rel", Utility.ParseRelationship(link.Rel))
             insertDataRow("", "Type", Utility.ParseMediaType(link.Type))
-            If link.HRef IsNot DefaultValues.Uri Then insertDataRow("", "Href", XMLEncoding(link.HRef.AbsoluteUri))
+            If link.HRef IsNot DefaultValues.FeedUri Then insertDataRow("", "Href", XMLEncoding(link.HRef.AbsoluteUri))
             If link.Title.Length <> 0 Then insertDataRow("", "Title", XMLEncoding(link.Title))
         Next
 
         If feed03.Author IsNot Nothing Then
             insertDataRow("Author", "", "")
             If feed03.Author.Name.Length Then insertDataRow("", "Name", XMLEncoding(feed03.Author.Name))
-            If feed03.Author.Url IsNot DefaultValues.Uri Then insertDataRow("", "Url", XMLEncoding(feed03.Author.Url.AbsoluteUri))
+            If feed03.Author.Url IsNot DefaultValues.FeedUri Then insertDataRow("", "Url", XMLEncoding(feed03.Author.Url.AbsoluteUri))
             If feed03.Author.Email.Length Then insertDataRow("", "Email", XMLEncoding(feed03.Author.Email))
         End If
 
@@ -226,12 +226,12 @@ Public Class AtomLoad
             For Each contributor As AtomPersonConstruct In feed03.Contributors
                 insertDataRow("Contributor", "", "")
                 If contributor.Name.Length Then insertDataRow("", "Name", XMLEncoding(contributor.Name))
-                If contributor.Url IsNot DefaultValues.Uri Then insertDataRow("", "Url", XMLEncoding(contributor.Url.AbsoluteUri))
+                If contributor.Url IsNot DefaultValues.FeedUri Then insertDataRow("", "Url", XMLEncoding(contributor.Url.AbsoluteUri))
                 If contributor.Email.Length Then insertDataRow("", "Email", XMLEncoding(contributor.Email))
             Next
         End If
 
-        If feed03.Id IsNot DefaultValues.Uri Then insertDataRow("Id", "", XMLEncoding(feed03.Id.AbsoluteUri))
+        If feed03.Id IsNot DefaultValues.FeedUri Then insertDataRow("Id", "", XMLEncoding(feed03.Id.AbsoluteUri))
         If feed03.Copyright IsNot Nothing Then
             If feed03.Copyright.Content.Length Then insertDataRow("Copyright", "", XMLEncoding(feed03.Copyright.Content))
             If feed03.Copyright.Mode <> DefaultValues.Mode Then insertDataRow("", "Mode", feed03.Copyright.Mode.ToString)
@@ -307,7 +307,7 @@ Public Class AtomLoad
                 insertDataRow("Link", "", "")
                 insertDataRow("", "Rel", Utility.ParseRelationship(link.Rel))
                 insertDataRow("", "Type", Utility.ParseMediaType(link.Type))
-                If link.HRef IsNot DefaultValues.Uri Then insertDataRow("", "Href", XMLEncoding(link.HRef.AbsoluteUri))
+                If link.HRef IsNot DefaultValues.FeedUri Then insertDataRow("", "Href", XMLEncoding(link.HRef.AbsoluteUri))
                 If link.HrefLang <> DefaultValues.Language Then insertDataRow("", "HrefLang", Utility.ParseLanguage(link.HrefLang))
                 If link.Length <> -1 Then insertDataRow("", "Length", link.Length.ToString)
                 If link.Title.Length Then insertDataRow("", "Title", XMLEncoding(link.Title))
@@ -318,7 +318,7 @@ Public Class AtomLoad
             For Each author As AtomPersonConstruct In feed10.Authors
                 insertDataRow("Author", "", "")
                 If author.Name.Length Then insertDataRow("", "Name", XMLEncoding(author.Name))
-                If author.Uri IsNot DefaultValues.Uri Then insertDataRow("", "Uri", XMLEncoding(author.Uri.AbsoluteUri))
+                If author.Uri IsNot DefaultValues.FeedUri Then insertDataRow("", "Uri", XMLEncoding(author.Uri.AbsoluteUri))
                 If author.Email.Length >= 45 Then
                     insertDataRow("", "Email", XMLEncoding(author.Email))
                 ElseIf author.Email.Length Then
@@ -331,13 +331,13 @@ Public Class AtomLoad
             For Each contributor As AtomPersonConstruct In feed10.Contributors
                 insertDataRow("Contributor", "", "")
                 If contributor.Name.Length Then insertDataRow("", "Name", XMLEncoding(contributor.Name))
-                If contributor.Uri IsNot DefaultValues.Uri Then insertDataRow("", "Uri", XMLEncoding(contributor.Uri.AbsoluteUri))
+                If contributor.Uri IsNot DefaultValues.FeedUri Then insertDataRow("", "Uri", XMLEncoding(contributor.Uri.AbsoluteUri))
                 If contributor.Email.Length Then insertDataRow("", "Email", XMLEncoding(contributor.Email))
             Next
         End If
 
 
-        If feed10.Id IsNot DefaultValues.Uri Then insertDataRow("Id", "", XMLEncoding(feed10.Id.AbsoluteUri))
+        If feed10.Id IsNot DefaultValues.FeedUri Then insertDataRow("Id", "", XMLEncoding(feed10.Id.AbsoluteUri))
 
         If feed10.Icon IsNot Nothing AndAlso feed10.Icon.Content.Length Then insertDataRow("Icon", "", XMLEncoding(feed10.Icon.Content))
         If feed10.Logo IsNot Nothing AndAlso feed10.Logo.Content.Length Then insertDataRow("Logo", "", XMLEncoding(feed10.Logo.Content))
@@ -374,7 +374,7 @@ Public Class AtomLoad
                     insertDataRow("Link", "", "")
                     insertDataRow("", "Rel", Utility.ParseRelationship(link.Rel))
                     insertDataRow("", "Type", Utility.ParseMediaType(link.Type))
-                    If link.HRef IsNot DefaultValues.Uri Then insertDataRow("", "Href", XMLEncoding(link.HRef.AbsoluteUri))
+                    If link.HRef IsNot DefaultValues.FeedUri Then insertDataRow("", "Href", XMLEncoding(link.HRef.AbsoluteUri))
                     If link.Title.Length Then insertDataRow("", "Title", XMLEncoding(link.Title))
                 Next
             End If
@@ -382,7 +382,7 @@ Public Class AtomLoad
             If entry.Author IsNot Nothing Then
                 insertDataRow("Author", "", "")
                 If entry.Author.Name.Length Then insertDataRow("", "Name", XMLEncoding(entry.Author.Name))
-                If entry.Author.Uri IsNot DefaultValues.Uri Then insertDataRow("", "Url", XMLEncoding(entry.Author.Url.AbsoluteUri))
+                If entry.Author.Uri IsNot DefaultValues.FeedUri Then insertDataRow("", "Url", XMLEncoding(entry.Author.Url.AbsoluteUri))
                 If entry.Author.Email.Length Then insertDataRow("", "Email", XMLEncoding(entry.Author.Email))
             End If
 
@@ -390,12 +390,12 @@ Public Class AtomLoad
                 For Each contributor As AtomPersonConstruct In entry.Contributors
                     insertDataRow("Contribute", "", "")
                     If contributor.Name.Length Then insertDataRow("", "Name", XMLEncoding(contributor.Name))
-                    If contributor.Url IsNot DefaultValues.Uri Then insertDataRow("", "Url", XMLEncoding(contributor.Url.AbsoluteUri))
+                    If contributor.Url IsNot DefaultValues.FeedUri Then insertDataRow("", "Url", XMLEncoding(contributor.Url.AbsoluteUri))
                     If contributor.Email.Length Then insertDataRow("", "Email", XMLEncoding(contributor.Email))
                 Next
             End If
 
-            If entry.Id IsNot DefaultValues.Uri AndAlso entry.Id.AbsoluteUri.Length Then insertDataRow("Id", "", XMLEncoding(entry.Id.AbsoluteUri))
+            If entry.Id IsNot DefaultValues.FeedUri AndAlso entry.Id.AbsoluteUri.Length Then insertDataRow("Id", "", XMLEncoding(entry.Id.AbsoluteUri))
             If entry.Modified IsNot Nothing Then insertDataRow("Modified", "", ParseDate(entry.Modified))
             If entry.Issued IsNot Nothing Then insertDataRow("Issued", "", ParseDate(entry.Issued))
             If entry.Created IsNot Nothing Then insertDataRow("Created", "", ParseDate(entry.Created))
@@ -439,7 +439,7 @@ Public Class AtomLoad
                 insertDataRow("Link", "", "")
                 insertDataRow("", "Rel", Utility.ParseRelationship(link.Rel))
                 insertDataRow("", "Type", Utility.ParseMediaType(link.Type))
-                If link.HRef IsNot DefaultValues.Uri Then insertDataRow("", "Href", XMLEncoding(link.HRef.AbsoluteUri))
+                If link.HRef IsNot DefaultValues.FeedUri Then insertDataRow("", "Href", XMLEncoding(link.HRef.AbsoluteUri))
                 If link.Title.Length Then insertDataRow("", "Title", XMLEncoding(link.Title))
                 If link.Length <> -1 Then insertDataRow("", "Length", link.Length.ToString)
                 If link.HrefLang <> DefaultValues.Language Then insertDataRow("", "Launguage", Utility.ParseLanguage(link.HrefLang))
@@ -449,7 +449,7 @@ Public Class AtomLoad
                 For Each category As AtomCategoryConstruct In entry.Categories
                     insertDataRow("Category", "", "")
                     If category.Term.Length Then insertDataRow("", "Term", category.Term)
-                    If category.Scheme IsNot DefaultValues.Uri Then insertDataRow("", "Scheme", XMLEncoding(category.Scheme.AbsoluteUri))
+                    If category.Scheme IsNot DefaultValues.FeedUri Then insertDataRow("", "Scheme", XMLEncoding(category.Scheme.AbsoluteUri))
                     If category.Label.Length Then insertDataRow("", "Label", category.Label)
                 Next
             End If
@@ -458,7 +458,7 @@ Public Class AtomLoad
                 For Each author As AtomPersonConstruct In entry.Authors
                     insertDataRow("Author", "", "")
                     If author.Name.Length Then insertDataRow("", "Name", XMLEncoding(author.Name))
-                    If author.Uri IsNot DefaultValues.Uri Then insertDataRow("", "Uri", XMLEncoding(author.Uri.AbsoluteUri))
+                    If author.Uri IsNot DefaultValues.FeedUri Then insertDataRow("", "Uri", XMLEncoding(author.Uri.AbsoluteUri))
                     If author.Email.Length Then insertDataRow("", "Email", XMLEncoding(author.Email))
                 Next
             End If
@@ -467,12 +467,12 @@ Public Class AtomLoad
             For Each contributor As AtomPersonConstruct In entry.Contributors
                 insertDataRow("Contribute", "", "")
                 If contributor.Name.Length Then insertDataRow("", "Name", contributor.Name)
-                If contributor.Uri IsNot DefaultValues.Uri Then insertDataRow("", "Url", XMLEncoding(contributor.Uri.AbsoluteUri))
+                If contributor.Uri IsNot DefaultValues.FeedUri Then insertDataRow("", "Url", XMLEncoding(contributor.Uri.AbsoluteUri))
                 If contributor.Email.Length Then insertDataRow("", "Email", XMLEncoding(contributor.Email))
             Next
 
             If entry.Updated IsNot Nothing Then insertDataRow("Updated", "", ParseDate(entry.Updated))
-            If entry.Id IsNot DefaultValues.Uri AndAlso entry.Id.AbsoluteUri.Length Then insertDataRow("Id", "", XMLEncoding(entry.Id.AbsoluteUri))
+            If entry.Id IsNot DefaultValues.FeedUri AndAlso entry.Id.AbsoluteUri.Length Then insertDataRow("Id", "", XMLEncoding(entry.Id.AbsoluteUri))
             If entry.Published IsNot Nothing Then insertDataRow("Published", "", ParseDate(entry.Published))
 
             If entry.Summary IsNot Nothing Then
@@ -493,7 +493,7 @@ Public Class AtomLoad
             If entry.Source IsNot Nothing Then
                 For Each source As AtomSourceConstruct In entry.Source
                     insertDataRow("Source", "", "")
-                    If source.Id IsNot DefaultValues.Uri AndAlso source.Id.AbsoluteUri.Length Then insertDataRow("", "Id", XMLEncoding(source.Id.AbsoluteUri))
+                    If source.Id IsNot DefaultValues.FeedUri AndAlso source.Id.AbsoluteUri.Length Then insertDataRow("", "Id", XMLEncoding(source.Id.AbsoluteUri))
                     If source.Rights.Length Then insertDataRow("", "Rights", source.Rights)
                     If source.Title.Length Then insertDataRow("", "Title", XMLEncoding(source.Title))
                     If source.Updated.DateTime.ToString() IsNot Nothing Then insertDataRow("", "Updated", ParseDate(source.Updated))
@@ -559,8 +559,8 @@ Public Class AtomLoad
         Dim ifoap As IFormatProvider = CultureInfo.CurrentCulture
         strTimeZone = String.Empty
         strTimeZoneSign = String.Empty
-        'If the offset differs from the default offset then Append "Z"
-        If TimeSpan.Compare(dtDate.UtcOffset, DefaultValues.UtcOffset) <> 0 Then
+        'If the offset is the default offset then Append "Z"
+        If TimeSpan.Compare(dtDate.UtcOffset, DefaultValues.UtcOffset) = 0 Then
             strTimeZone = "Z"
         Else
             strTimeZone = dtDate.UtcOffset.ToString.Substring(0, (dtDate.UtcOffset.ToString.Length - 3))

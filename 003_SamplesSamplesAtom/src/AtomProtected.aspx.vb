@@ -111,12 +111,12 @@ Public Class AtomProtected
 
             'determine what version of feed we are displaying
             Select Case loadedFeed.Version
-                Case AtomVersion.version03
+                Case AtomVersion.Atom03
                     dgAtomFeed.DataSource = DisplayFeed03(CType(loadedFeed, AtomFeed03))
                     dgAtomFeed.DataBind()
                     dgEntry.DataSource = DisplayEntry03(CType(loadedFeed, AtomFeed03))
                     dgEntry.DataBind()
-                Case AtomVersion.version10
+                Case AtomVersion.Atom10
                     dgAtomFeed.DataSource = DisplayFeed10(CType(loadedFeed, AtomFeed10))
                     dgAtomFeed.DataBind()
                     dgEntry.DataSource = DisplayEntry10(CType(loadedFeed, AtomFeed10))
@@ -235,7 +235,7 @@ Public Class AtomProtected
             insertDataRow("Link", "", "")
             insertDataRow("", "Rel", Utility.ParseRelationship(feedlink.Rel))
             insertDataRow("", "Type", Utility.ParseMediaType(feedlink.Type))
-            If feedlink.HRef IsNot DefaultValues.Uri Then
+            If feedlink.HRef IsNot DefaultValues.FeedUri Then
                 insertDataRow("", "Href", XMLEncoding(feedlink.HRef.AbsoluteUri))
             End If
             If feedlink.Title.Length <> 0 Then
@@ -247,7 +247,7 @@ Public Class AtomProtected
             If feed03.Author.Name.Length <> 0 Then
                 insertDataRow("", "Name", XMLEncoding(feed03.Author.Name))
             End If
-            If feed03.Author.Url IsNot DefaultValues.Uri Then
+            If feed03.Author.Url IsNot DefaultValues.FeedUri Then
                 insertDataRow("", "Url", XMLEncoding(feed03.Author.Url.AbsoluteUri))
             End If
             If feed03.Author.Email.Length <> 0 Then
@@ -261,7 +261,7 @@ Public Class AtomProtected
                 If fcontributor.Name.Length <> 0 Then
                     insertDataRow("", "Name", XMLEncoding(fcontributor.Name))
                 End If
-                If fcontributor.Url IsNot DefaultValues.Uri Then
+                If fcontributor.Url IsNot DefaultValues.FeedUri Then
                     insertDataRow("", "Url", XMLEncoding(fcontributor.Url.AbsoluteUri))
                 End If
                 If fcontributor.Email.Length <> 0 Then
@@ -270,7 +270,7 @@ Public Class AtomProtected
             Next
         End If
 
-        If feed03.Id IsNot DefaultValues.Uri Then
+        If feed03.Id IsNot DefaultValues.FeedUri Then
             insertDataRow("Id", "", XMLEncoding(feed03.Id.AbsoluteUri))
         End If
 
@@ -366,7 +366,7 @@ Public Class AtomProtected
                 insertDataRow("Link", "", "")
                 insertDataRow("", "Rel", Utility.ParseRelationship(feedlink.Rel))
                 insertDataRow("", "Type", Utility.ParseMediaType(feedlink.Type))
-                If feedlink.HRef IsNot DefaultValues.Uri Then
+                If feedlink.HRef IsNot DefaultValues.FeedUri Then
                     insertDataRow("", "Href", XMLEncoding(feedlink.HRef.AbsoluteUri))
                 End If
                 If feedlink.HrefLang <> DefaultValues.Language Then
@@ -386,7 +386,7 @@ Public Class AtomProtected
                 If fauthor.Name.Length <> 0 Then
                     insertDataRow("", "Name", XMLEncoding(fauthor.Name))
                 End If
-                If fauthor.Uri IsNot DefaultValues.Uri Then
+                If fauthor.Uri IsNot DefaultValues.FeedUri Then
                     insertDataRow("", "Uri", XMLEncoding(fauthor.Uri.AbsoluteUri))
                 End If
                 If fauthor.Email.Length >= 45 Then
@@ -402,7 +402,7 @@ Public Class AtomProtected
                 If fcontributor.Name.Length <> 0 Then
                     insertDataRow("", "Name", XMLEncoding(fcontributor.Name))
                 End If
-                If fcontributor.Uri IsNot DefaultValues.Uri Then
+                If fcontributor.Uri IsNot DefaultValues.FeedUri Then
                     insertDataRow("", "Uri", XMLEncoding(fcontributor.Uri.AbsoluteUri))
                 End If
                 If fcontributor.Email.Length <> 0 Then
@@ -410,7 +410,7 @@ Public Class AtomProtected
                 End If
             Next
         End If
-        If feed10.Id IsNot DefaultValues.Uri Then
+        If feed10.Id IsNot DefaultValues.FeedUri Then
             insertDataRow("Id", "", XMLEncoding(feed10.Id.AbsoluteUri))
         End If
         If feed10.Icon IsNot Nothing AndAlso feed10.Icon.Content.Length <> 0 Then
@@ -472,7 +472,7 @@ Public Class AtomProtected
                     insertDataRow("Link", "", "")
                     insertDataRow("", "Rel", Utility.ParseRelationship(entrylink.Rel))
                     insertDataRow("", "Type", Utility.ParseMediaType(entrylink.Type))
-                    If entrylink.HRef IsNot DefaultValues.Uri Then
+                    If entrylink.HRef IsNot DefaultValues.FeedUri Then
                         insertDataRow("", "Href", XMLEncoding(entrylink.HRef.AbsoluteUri))
                     End If
                     If entrylink.Title.Length <> 0 Then
@@ -485,7 +485,7 @@ Public Class AtomProtected
                 If entry.Author.Name.Length <> 0 Then
                     insertDataRow("", "Name", XMLEncoding(entry.Author.Name))
                 End If
-                If entry.Author.Uri IsNot DefaultValues.Uri Then
+                If entry.Author.Uri IsNot DefaultValues.FeedUri Then
                     insertDataRow("", "Url", XMLEncoding(entry.Author.Url.AbsoluteUri))
                 End If
                 If entry.Author.Email.Length <> 0 Then
@@ -498,7 +498,7 @@ Public Class AtomProtected
                     If fcontributor.Name.Length <> 0 Then
                         insertDataRow("", "Name", XMLEncoding(fcontributor.Name))
                     End If
-                    If fcontributor.Url IsNot DefaultValues.Uri Then
+                    If fcontributor.Url IsNot DefaultValues.FeedUri Then
                         insertDataRow("", "Url", XMLEncoding(fcontributor.Url.AbsoluteUri))
                     End If
                     If fcontributor.Email.Length <> 0 Then
@@ -506,7 +506,7 @@ Public Class AtomProtected
                     End If
                 Next
             End If
-            If entry.Id IsNot DefaultValues.Uri AndAlso entry.Id.AbsoluteUri.Length <> 0 Then
+            If entry.Id IsNot DefaultValues.FeedUri AndAlso entry.Id.AbsoluteUri.Length <> 0 Then
                 insertDataRow("Id", "", XMLEncoding(entry.Id.AbsoluteUri))
             End If
             If entry.Modified IsNot Nothing Then
@@ -571,7 +571,7 @@ Public Class AtomProtected
                 insertDataRow("Link", "", "")
                 insertDataRow("", "Rel", Utility.ParseRelationship(entrylink.Rel))
                 insertDataRow("", "Type", Utility.ParseMediaType(entrylink.Type))
-                If entrylink.HRef IsNot DefaultValues.Uri Then
+                If entrylink.HRef IsNot DefaultValues.FeedUri Then
                     insertDataRow("", "Href", XMLEncoding(entrylink.HRef.AbsoluteUri))
                 End If
                 If entrylink.Title.Length <> 0 Then
@@ -590,7 +590,7 @@ Public Class AtomProtected
                     If fcategory.Term.Length <> 0 Then
                         insertDataRow("", "Term", fcategory.Term)
                     End If
-                    If fcategory.Scheme IsNot DefaultValues.Uri Then
+                    If fcategory.Scheme IsNot DefaultValues.FeedUri Then
                         insertDataRow("", "Scheme", XMLEncoding(fcategory.Scheme.AbsoluteUri))
                     End If
                     If fcategory.Label.Length <> 0 Then
@@ -604,7 +604,7 @@ Public Class AtomProtected
                     If fauthor.Name.Length <> 0 Then
                         insertDataRow("", "Name", XMLEncoding(fauthor.Name))
                     End If
-                    If fauthor.Uri IsNot DefaultValues.Uri Then
+                    If fauthor.Uri IsNot DefaultValues.FeedUri Then
                         insertDataRow("", "Uri", XMLEncoding(fauthor.Uri.AbsoluteUri))
                     End If
                     If fauthor.Email.Length <> 0 Then
@@ -620,7 +620,7 @@ Public Class AtomProtected
                 If fcontributor.Name.Length <> 0 Then
                     insertDataRow("", "Name", fcontributor.Name)
                 End If
-                If fcontributor.Uri IsNot DefaultValues.Uri Then
+                If fcontributor.Uri IsNot DefaultValues.FeedUri Then
                     insertDataRow("", "Url", XMLEncoding(fcontributor.Uri.AbsoluteUri))
                 End If
                 If fcontributor.Email.Length <> 0 Then
@@ -630,7 +630,7 @@ Public Class AtomProtected
             If entry.Updated IsNot Nothing Then
                 insertDataRow("Updated", "", ParseDate(entry.Updated))
             End If
-            If entry.Id IsNot DefaultValues.Uri AndAlso entry.Id.AbsoluteUri.Length <> 0 Then
+            If entry.Id IsNot DefaultValues.FeedUri AndAlso entry.Id.AbsoluteUri.Length <> 0 Then
                 insertDataRow("Id", "", XMLEncoding(entry.Id.AbsoluteUri))
             End If
             If entry.Published IsNot Nothing Then
@@ -661,7 +661,7 @@ Public Class AtomProtected
                 For Each fsource As AtomSourceConstruct In entry.Source
                     ' SOURCES ELEMENTS AND ATTRIBUTES PRINT 
                     insertDataRow("Source", "", "")
-                    If fsource.Id IsNot DefaultValues.Uri AndAlso fsource.Id.AbsoluteUri.Length <> 0 Then
+                    If fsource.Id IsNot DefaultValues.FeedUri AndAlso fsource.Id.AbsoluteUri.Length <> 0 Then
                         insertDataRow("", "Id", XMLEncoding(fsource.Id.AbsoluteUri))
                     End If
                     If fsource.Rights.Length <> 0 Then
@@ -731,7 +731,7 @@ Public Class AtomProtected
         Dim strFormatted As String
         Dim strVal As String = String.Empty
         Dim strAdd As String = String.Empty
-        If TimeSpan.Compare(dtDate.UtcOffset, DefaultValues.UtcOffset) <> 0 Then
+        If TimeSpan.Compare(dtDate.UtcOffset, DefaultValues.UtcOffset) = 0 Then
             strVal = "Z"
         Else
             strVal = dtDate.UtcOffset.ToString.Substring(0, dtDate.UtcOffset.ToString.Length - 3)

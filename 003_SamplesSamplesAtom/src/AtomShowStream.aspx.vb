@@ -19,12 +19,12 @@ Public Class AtomShowStream
                 Dim feed As AtomFeed = AtomFeed.Load(Request.QueryString("url"))
 
                 Select Case feed.Version
-                    Case AtomVersion.V03, AtomVersion.V03Draft
+                    Case AtomVersion.Atom03, AtomVersion.AtomDraft0201
                         Dim feed03 As AtomFeed03 = feed
                         feed03.Save(Response.OutputStream)
                         Exit Select
 
-                    Case AtomVersion.V10
+                    Case AtomVersion.Atom10
                         Dim feed10 As AtomFeed10 = feed
                         feed10.Save(Response.OutputStream)
                         Exit Select

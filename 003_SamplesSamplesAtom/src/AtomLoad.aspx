@@ -1,0 +1,48 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="Samples.Samples.Atom.AtomLoad" %>
+<!DOCTYPE html>
+<html>
+<head>
+<title>Load an Atom feed</title>
+<script type="text/javascript">
+function EnableDiableURLControls() {
+    var enter = document.getElementById('rdEnterUrl').checked;
+    document.getElementById('ddlURL').disabled = enter;
+    document.getElementById('txtURL').disabled = !enter;
+    return true;
+}
+function checkURL() {
+    var box = document.getElementById('txtURL');
+    if (document.getElementById('rdEnterUrl').checked && (box.value == '' || box.value == 'http://')) {
+        alert('Please enter the address of a feed.');
+        return false;
+    }
+    return true;
+}
+function ShowError() {
+    var err = document.getElementById('lblError');
+    err.style.display = err.style.display == 'none' ? '' : 'none';
+    return false;
+}
+</script>
+</head>
+<body onload="EnableDiableURLControls()">
+<form id="Form1" runat="server">
+<h2>Load an Atom feed</h2>
+<table>
+<tr><td><asp:RadioButton id="rdSelectUrl" runat="server" GroupName="url" Text="Select a sample feed" /></td>
+    <td><asp:DropDownList id="ddlURL" runat="server" /></td></tr>
+<tr><td><asp:RadioButton id="rdEnterUrl" runat="server" GroupName="url" Text="Enter the address of a feed" /></td>
+    <td><asp:TextBox id="txtURL" runat="server" Columns="60" /></td></tr>
+<tr><td></td><td><asp:Button id="btnLoad" runat="server" Text="Load" /></td></tr>
+</table>
+<p><asp:Label id="lblMsg" runat="server" ForeColor="Red" />
+<asp:HyperLink id="hlViewError" runat="server" />
+<asp:Label id="lblError" runat="server" style="display:none" /></p>
+<a id="lnk" runat="server" name="bm"></a>
+<p><asp:Label id="lblFeed" runat="server" Font-Bold="true" /></p>
+<asp:DataGrid id="dgAtomFeed" runat="server" AutoGenerateColumns="true" Width="100%" />
+<p><asp:Label id="lblEntry" runat="server" Font-Bold="true" /></p>
+<asp:DataGrid id="dgEntry" runat="server" AutoGenerateColumns="true" Width="100%" />
+</form>
+</body>
+</html>
