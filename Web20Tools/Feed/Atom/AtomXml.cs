@@ -32,12 +32,9 @@ namespace Web20Tools.Feed.Atom
         internal static FeedUri Uri(string text, Uri baseUri)
         {
             text = text.Trim();
-            Uri absolute;
+            // A relative address is taken relative to the feed's own address.
             if (baseUri != null && !System.Uri.IsWellFormedUriString(text, UriKind.Absolute))
-            {
-                absolute = new Uri(baseUri, text);
-                return new FeedUri(absolute.AbsoluteUri);
-            }
+                return new FeedUri(new Uri(baseUri, text).AbsoluteUri);
             return new FeedUri(text);
         }
 
