@@ -150,16 +150,7 @@ namespace Web20Tools.Feed.Atom
             feed.Modified = AtomXml.Copy(Updated, "modified");
             foreach (AtomLink link in Links)
                 feed.Links.Add(AtomXml.Copy(link));
-            // Atom 0.3 has one author: the first; the others stay as contributors.
-            for (int i = 0; i < Authors.Count; i++)
-            {
-                if (i == 0)
-                    feed.Author = AtomXml.Copy(Authors[i]);
-                else
-                    feed.Contributors.Add(AtomXml.Copy(Authors[i]));
-            }
-            foreach (AtomPersonConstruct contributor in Contributors)
-                feed.Contributors.Add(AtomXml.Copy(contributor));
+            feed.Author = AtomXml.People03(Authors, Contributors, feed.Contributors);
             foreach (ScopedElement element in AdditionalElements)
                 feed.AdditionalElements.Add(element);
             foreach (AtomEntry10 entry in Entries)
@@ -299,15 +290,7 @@ namespace Web20Tools.Feed.Atom
                 entry.Contents.Add(AtomXml.To03(Content, new AtomContent()));
             foreach (AtomLink link in Links)
                 entry.Links.Add(AtomXml.Copy(link));
-            for (int i = 0; i < Authors.Count; i++)
-            {
-                if (i == 0)
-                    entry.Author = AtomXml.Copy(Authors[i]);
-                else
-                    entry.Contributors.Add(AtomXml.Copy(Authors[i]));
-            }
-            foreach (AtomPersonConstruct contributor in Contributors)
-                entry.Contributors.Add(AtomXml.Copy(contributor));
+            entry.Author = AtomXml.People03(Authors, Contributors, entry.Contributors);
             foreach (ScopedElement element in AdditionalElements)
                 entry.AdditionalElements.Add(element);
             return entry;

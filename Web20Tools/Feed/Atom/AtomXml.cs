@@ -270,6 +270,20 @@ namespace Web20Tools.Feed.Atom
             return copy;
         }
 
+        /// <summary>
+        /// Atom 0.3 has one author: the first is returned; the other authors, then the
+        /// contributors, are copied into the 0.3 contributors.
+        /// </summary>
+        internal static AtomPersonConstruct People03(Collection<AtomPersonConstruct> authors,
+            Collection<AtomPersonConstruct> contributors, Collection<AtomPersonConstruct> contributors03)
+        {
+            for (int i = 1; i < authors.Count; i++)
+                contributors03.Add(Copy(authors[i]));
+            foreach (AtomPersonConstruct contributor in contributors)
+                contributors03.Add(Copy(contributor));
+            return authors.Count > 0 ? Copy(authors[0]) : null;
+        }
+
         internal static AtomDateConstruct Copy(AtomDateConstruct date, string name)
         {
             if (date == null)
