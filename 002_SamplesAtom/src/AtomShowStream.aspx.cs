@@ -17,7 +17,9 @@ namespace Samples.Atom {
             Response.ContentType = "application/xml";
 			License.LoadLicense();
 
-			if(!IsPostBack && Request.QueryString["url"] != null){
+			Uri url ;
+			if(!IsPostBack && Request.QueryString["url"] != null && Uri.TryCreate(Request.QueryString["url"], UriKind.Absolute, out url)
+				&& (url.Scheme == Uri.UriSchemeHttp || url.Scheme == Uri.UriSchemeHttps)){
 				try{
 					AtomFeed atomFeed = AtomFeed.Load(Request.QueryString["url"]) ;		
 					switch(atomFeed.Version){
