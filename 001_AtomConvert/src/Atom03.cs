@@ -37,8 +37,8 @@ namespace AtomConvert
 	        {
 	   
 		        // Optional scheme with up to two slashes and a path, then an optional fragment
-		        // after '#'.
-		        objRegularExpression = new Regex(@"(([a-zA-Z][0-9a-zA-Z+\-\.]*:)?/{0,2}[0-9a-zA-Z;/?:@&=+$\.\-_!~*'()%]+)?(#[0-9a-zA-Z;/?:@&=+$\.\-_!~*'()%]+)?");
+		        // after '#'; the pattern must cover the whole text.
+		        objRegularExpression = new Regex(@"^(([a-zA-Z][0-9a-zA-Z+\-\.]*:)?/{0,2}[0-9a-zA-Z;/?:@&=+$\.\-_!~*'()%]+)?(#[0-9a-zA-Z;/?:@&=+$\.\-_!~*'()%]+)?$");
 		        if (!objRegularExpression.IsMatch(surl))
 		        {
                     return false;
@@ -200,11 +200,10 @@ namespace AtomConvert
                         strData.Append("	Url	: " + XMLEncoding(feed03.Author.Url.AbsoluteUri) + Environment.NewLine);
                     }
                 }
-                // Here the value is decoded first and then cut at 40. Decoding can shorten the
-                // text, so the cut applies to the decoded string.
+                // The value is cut at 40 and then decoded, as the other values are.
                 if (feed03.Author.Email.Length > 40)
                 {
-                    strData.Append("	Email	: " + XMLEncoding(feed03.Author.Email).Substring(0, 40) + "..." + Environment.NewLine);
+                    strData.Append("	Email	: " + XMLEncoding(feed03.Author.Email.Substring(0, 40)) + "..." + Environment.NewLine);
                 }
                 else if (feed03.Author.Email.Length != 0)
                 {
@@ -599,10 +598,9 @@ namespace AtomConvert
             // A null input gives an empty builder, so the method returns an empty string rather
             // than failing.
             StringBuilder sb = new StringBuilder(stitle);
-             // "&amp;" is replaced first, so text such as "&amp;lt;" turns into "&lt;" and then
-             // into "<" in the same pass. Changing the order of these calls changes that output.
-             // Line breaks are removed so that each value stays on one summary line.
-             sb.Replace("&amp;", "&").Replace("&apos;", "'").Replace("&quot;", "\"").Replace("&lt;", "<").Replace("&gt;", ">").Replace("\n", "").Replace("\r", "");
+             // "&amp;" is replaced last, so text such as "&amp;lt;" turns into "&lt;" and is not
+             // decoded twice. Line breaks are removed so that each value stays on one summary line.
+             sb.Replace("&apos;", "'").Replace("&quot;", "\"").Replace("&lt;", "<").Replace("&gt;", ">").Replace("&amp;", "&").Replace("\n", "").Replace("\r", "");
              // Trimming runs after decoding, so spaces revealed at either end are removed as well.
              return sb.ToString().Trim();
         }

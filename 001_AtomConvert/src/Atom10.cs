@@ -151,9 +151,7 @@ namespace AtomConvert
 							strData.Append("\tUri\t: "+XMLEncoding(pers.Uri.AbsoluteUri)+Environment.NewLine);						
 					}
 
-					// This test uses >= instead of >. An email of exactly 45 characters is still
-					// shown as its 45 characters plus "...".
-					if(pers.Email.Length>=range)
+					if(pers.Email.Length>range)
 						strData.Append("\tEmail\t: "+XMLEncoding(pers.Email.Substring(0,range))+"..."+Environment.NewLine);
 					else if(pers.Email.Length!=0)
 						strData.Append("\tEmail\t: "+XMLEncoding(pers.Email)+Environment.NewLine);
@@ -386,19 +384,20 @@ namespace AtomConvert
 						if(person.Uri!=DefaultValues.FeedUri)
 						{
 							if(person.Uri.AbsoluteUri.Length>range)
-								strData.Append("\tUrl\t: "+person.Uri.AbsoluteUri.Substring(0,range)+"..."+Environment.NewLine);
+								strData.Append("\tUrl\t: "+XMLEncoding(person.Uri.AbsoluteUri.Substring(0,range))+"..."+Environment.NewLine);
 							else
 								strData.Append("\tUrl\t: "+XMLEncoding(person.Uri.AbsoluteUri)+Environment.NewLine);
 						}
 						if(person.Email.Length>range)
 						{
-							strData.Append("\tEmail\t: "+person.Email.Substring(0,range)+"...");
+							strData.Append("\tEmail\t: "+XMLEncoding(person.Email.Substring(0,range))+"...");
 							strData.Append(Environment.NewLine);
 						}
 						else if(person.Email.Length!=0)
 							strData.Append("\tEmail\t: "+XMLEncoding(person.Email)+Environment.NewLine);
 
 					}
+				}
 					if(entry.Updated!=null)
 					{
 						strData.Append("   Updated\t: "+ParseDate(entry.Updated));
@@ -537,7 +536,6 @@ namespace AtomConvert
 					}
 				
 					strData.Append(Environment.NewLine);
-				}
 			}
 		}
 
@@ -581,11 +579,10 @@ namespace AtomConvert
 		private string XMLEncoding(string stitle)
 		{	
 			System.Text.StringBuilder sbEncodeString=new System.Text.StringBuilder(stitle);
-			// "&amp;" is replaced first, so a later pattern can match text it produced. For
-			// example, "&amp;lt;" ends as "<", not "&lt;". Changing the order of these
-			// replacements changes the output.
-			sbEncodeString.Replace("&amp;","&").Replace("&apos;","'").Replace("&quot;","\"")
-				.Replace("&lt;","<").Replace("&gt;",">").Replace("\n","").Replace("\r","");
+			// "&amp;" is replaced last, so no later pattern can match text it produced: "&amp;lt;"
+			// ends as "&lt;", not "<".
+			sbEncodeString.Replace("&apos;","'").Replace("&quot;","\"")
+				.Replace("&lt;","<").Replace("&gt;",">").Replace("&amp;","&").Replace("\n","").Replace("\r","");
 			return sbEncodeString.ToString().Trim();
 		}
 	}

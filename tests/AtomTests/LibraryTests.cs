@@ -42,9 +42,10 @@ namespace AtomTests
         }
 
         [Fact]
-        public void CheckUrlRefusesOnlyANullAddress()
+        public void CheckUrlRefusesANullAddressAndTextThatIsNoAddress()
         {
             Assert.False(Atom03.CheckUrl(null));
+            Assert.False(Atom03.CheckUrl("not an address"));
             Assert.True(Atom03.CheckUrl(Feeds.Host + "atom03.xml"));
         }
 
@@ -90,7 +91,11 @@ namespace AtomTests
             content.Content = sixty;
             entry03.Contents.Add(content);
             feed03.Entries.Add(entry03);
+            // Longer than 40 only with its spaces: it is cut before the spaces are trimmed.
+            feed03.Author = new AtomPersonConstruct();
+            feed03.Author.Email = "   author@example.org                     ";
             string summary03 = new Atom03().DisplayFeed03(feed03);
+            Assert.Contains("\tEmail\t: author@example.org..." + NL, summary03);
             Assert.Contains("   Title\t: " + sixty.Substring(0, 40) + "..." + NL, summary03);
             Assert.Contains("\tHref\t: " + ("http://example.org/" + sixty).Substring(0, 40) + "..." + NL, summary03);
             Assert.Contains("   Content\t: " + sixty.Substring(0, 40) + NL, summary03);
