@@ -111,38 +111,39 @@ namespace Samples.Atom
 				//Method to load license
 				License.LoadLicense();
 
-				//Creates the connection object assigning with text in txtConnection textbox
-				SqlConnection connection
-					= new SqlConnection(txtConnection.Text);
-
-				connection.Open();
-				
-				//Creates the dataAdapter object that fills the DataSet object named 'Feed'
-				SqlDataAdapter dataAdapter
-                    = new SqlDataAdapter(txtFeedQuery.Text, connection);
-
-				DataSet dsFeed = new DataSet();
-				dsFeed.Locale= CultureInfo.InvariantCulture;
-				dataAdapter.Fill(dsFeed);
-				
-				dataAdapter
-					= new SqlDataAdapter(txtEntriesQuery.Text, connection);
-
-				DataSet dsEntry = new DataSet();
-				dsEntry.Locale= CultureInfo.InvariantCulture;
-				
-				dataAdapter.Fill(dsEntry);
-
-				//Checks whether the selected Version has the text 'Atom 1.0' and if the selector
-				//is 'True' calls the method to save Atom1.0 type feed and entries.
-				if(ddlVersions.SelectedItem.Text.Equals("Atom 1.0"))
+				//Creates the connection object with the connection string of the resources, closed on every path
+				using (SqlConnection connection
+					= new SqlConnection(stringManager.GetString("strConnectionString")))
 				{
-					saveAtom10(dsFeed, dsEntry);
-				}
-				else
-				{
-					//Method to save atom 0.3 type feed and entries
-					saveAtom03(dsFeed, dsEntry);
+					connection.Open();
+				
+					//Creates the dataAdapter object that fills the DataSet object named 'Feed'
+					SqlDataAdapter dataAdapter
+	                    = new SqlDataAdapter(stringManager.GetString("strFeedQuery"), connection);
+
+					DataSet dsFeed = new DataSet();
+					dsFeed.Locale= CultureInfo.InvariantCulture;
+					dataAdapter.Fill(dsFeed);
+				
+					dataAdapter
+						= new SqlDataAdapter(stringManager.GetString("strEntryQuery"), connection);
+
+					DataSet dsEntry = new DataSet();
+					dsEntry.Locale= CultureInfo.InvariantCulture;
+				
+					dataAdapter.Fill(dsEntry);
+
+					//Checks whether the selected Version has the text 'Atom 1.0' and if the selector
+					//is 'True' calls the method to save Atom1.0 type feed and entries.
+					if(ddlVersions.SelectedItem.Text.Equals("Atom 1.0"))
+					{
+						saveAtom10(dsFeed, dsEntry);
+					}
+					else
+					{
+						//Method to save atom 0.3 type feed and entries
+						saveAtom03(dsFeed, dsEntry);
+					}
 				}
 
 				hlViewError.Text = stringManager.GetString("strBlank");
