@@ -150,10 +150,10 @@ namespace Samples.Atom{
 					foreach(Web20Tools.Feed.Crawler.FeedInfo feedInfo in feeds){
 						//define data row 
 						DataRow drFeeds = dtFeeds.NewRow();
-						drFeeds["FeedUrl"] = feedInfo.FeedUrl;
+						drFeeds["FeedUrl"] = HttpUtility.HtmlEncode(Convert.ToString(feedInfo.FeedUrl));
 						drFeeds["FeedType"] = feedInfo.FeedType.ToString().ToUpper();
-						drFeeds["FeedTitle"] = feedInfo.FeedTitle;
-						drFeeds["FeedContent"] = feedInfo.FeedContentType;
+						drFeeds["FeedTitle"] = HttpUtility.HtmlEncode(feedInfo.FeedTitle);
+						drFeeds["FeedContent"] = HttpUtility.HtmlEncode(feedInfo.FeedContentType);
 						
 						//add data row to data table
 						dtFeeds.Rows.Add(drFeeds);
