@@ -137,14 +137,14 @@ Public Class AtomCombine
             End While
 
             outlink = New AtomLink()
-            If (Not txtchLink.Text.ToUpper.StartsWith("http://".ToUpper)) Then
+            If (Not txtchLink.Text.ToUpper.StartsWith("http://".ToUpper) AndAlso Not txtchLink.Text.ToUpper.StartsWith("https://".ToUpper)) Then
                 txtchLink.Text = "http://" + txtchLink.Text
             End If
             outlink.HRef = New FeedUri(txtchLink.Text)
 
             outingfeed.Links.Add(outlink)
 
-            If (Not txtchFeedId.Text.ToUpper.StartsWith("http://".ToUpper)) Then
+            If (Not txtchFeedId.Text.ToUpper.StartsWith("http://".ToUpper) AndAlso Not txtchFeedId.Text.ToUpper.StartsWith("https://".ToUpper)) Then
                 txtchFeedId.Text = "http://" + txtchFeedId.Text
             End If
             outingfeed.Id = New FeedUri(txtchFeedId.Text)
@@ -228,7 +228,7 @@ Public Class AtomCombine
             txtEnterUrl.Enabled = False
             ddlUrls.Enabled = True
         ElseIf (rdtxt.Checked = True) Then
-            If (Not txtEnterUrl.Text.ToUpper.StartsWith("http://".ToUpper)) Then
+            If (Not txtEnterUrl.Text.ToUpper.StartsWith("http://".ToUpper) AndAlso Not txtEnterUrl.Text.ToUpper.StartsWith("https://".ToUpper)) Then
                 txtEnterUrl.Text = "http://" + txtEnterUrl.Text
             End If
             lbURL.Items.Add(txtEnterUrl.Text)

@@ -179,7 +179,7 @@ Public Class AtomConvert
         End If
 
         If rdEnterUrl.Checked Then
-            If Not txtURL.Text.ToUpper().StartsWith("http://".ToUpper()) Then
+            If Not txtURL.Text.ToUpper().StartsWith("http://".ToUpper()) AndAlso Not txtURL.Text.ToUpper().StartsWith("https://".ToUpper()) Then
                 txtURL.Text = "http://" & txtURL.Text
             End If
             URL = txtURL.Text

@@ -144,12 +144,12 @@ Public Class AtomCreate
             '<feed>
             newAtomFeed01.Title = ifeedTitle
             lnk02 = New AtomLink()
-            If Not (txtFeedLinkHref.Text.ToUpper.StartsWith("http://".ToUpper)) Then
+            If Not (txtFeedLinkHref.Text.ToUpper.StartsWith("http://".ToUpper) OrElse txtFeedLinkHref.Text.ToUpper.StartsWith("https://".ToUpper)) Then
                 txtFeedLinkHref.Text = "http://" + txtFeedLinkHref.Text
             End If
             lnk02.HRef = New FeedUri(txtFeedLinkHref.Text)
             newAtomFeed01.Links.Add(lnk02)
-            If Not (txtFeedId.Text.ToUpper.StartsWith("http://".ToUpper)) Then
+            If Not (txtFeedId.Text.ToUpper.StartsWith("http://".ToUpper) OrElse txtFeedId.Text.ToUpper.StartsWith("https://".ToUpper)) Then
                 txtFeedId.Text = "http://" + txtFeedId.Text
             End If
             newAtomFeed01.Id = New FeedUri(txtFeedId.Text)
@@ -169,7 +169,7 @@ Public Class AtomCreate
             Dim ContentElement As AtomContentConstruct = New AtomContentConstruct("title", txtEntryTitle.Text)
             AtomObject.Title = ContentElement
             lnk03 = New AtomLink()
-            If Not (txtEntryLinkHref.Text.ToUpper.StartsWith("http://".ToUpper)) Then
+            If Not (txtEntryLinkHref.Text.ToUpper.StartsWith("http://".ToUpper) OrElse txtEntryLinkHref.Text.ToUpper.StartsWith("https://".ToUpper)) Then
                 txtEntryLinkHref.Text = "http://" + txtEntryLinkHref.Text
             End If
             lnk03.HRef = New FeedUri(txtEntryLinkHref.Text)
@@ -266,12 +266,12 @@ Public Class AtomCreate
             Dim ifeedTitle As AtomContentConstruct = New AtomContentConstruct("title", txtFeedTitle.Text)
             newAtomFeed.Title = ifeedTitle
             lnk = New AtomLink()
-            If Not (txtFeedLinkHref.Text.ToUpper.StartsWith("http://".ToUpper)) Then
+            If Not (txtFeedLinkHref.Text.ToUpper.StartsWith("http://".ToUpper) OrElse txtFeedLinkHref.Text.ToUpper.StartsWith("https://".ToUpper)) Then
                 txtFeedLinkHref.Text = "http://" + txtFeedLinkHref.Text
             End If
             lnk.HRef = New FeedUri(txtFeedLinkHref.Text)
             newAtomFeed.Links.Add(lnk)
-            If Not (txtFeedId.Text.ToUpper.StartsWith("http://".ToUpper)) Then
+            If Not (txtFeedId.Text.ToUpper.StartsWith("http://".ToUpper) OrElse txtFeedId.Text.ToUpper.StartsWith("https://".ToUpper)) Then
                 txtFeedId.Text = "http://" + txtFeedId.Text
             End If
             newAtomFeed.Id = New FeedUri(txtFeedId.Text)
@@ -283,14 +283,14 @@ Public Class AtomCreate
             Dim ContentElement As AtomContentConstruct = New AtomContentConstruct("title", txtEntryTitle.Text)
             AtomObject.Title = ContentElement
             lnk02 = New AtomLink()
-            If Not (txtEntryLinkHref.Text.ToUpper.StartsWith("http://".ToUpper)) Then
+            If Not (txtEntryLinkHref.Text.ToUpper.StartsWith("http://".ToUpper) OrElse txtEntryLinkHref.Text.ToUpper.StartsWith("https://".ToUpper)) Then
                 txtEntryLinkHref.Text = "http://" + txtEntryLinkHref.Text
             End If
             lnk02.HRef = New FeedUri(txtEntryLinkHref.Text)
             AtomObject.Links.Add(lnk02)
             Dim dtConstruct As AtomDateConstruct = New AtomDateConstruct("updated", Convert.ToDateTime(txtEntryModified.Text, System.Globalization.CultureInfo.CurrentCulture))
             AtomObject.Updated = dtConstruct
-            If Not (txtEntryId.Text.ToUpper.StartsWith("http://".ToUpper)) Then
+            If Not (txtEntryId.Text.ToUpper.StartsWith("http://".ToUpper) OrElse txtEntryId.Text.ToUpper.StartsWith("https://".ToUpper)) Then
                 txtEntryId.Text = "http://" + txtEntryId.Text
             End If
             AtomObject.Id = New FeedUri(txtEntryId.Text)

@@ -56,7 +56,7 @@ Public Class AtomFeedAutoDiscovery
 
         Try
             License.LoadLicense()
-            If Not txtSiteURL.Text.ToUpper.StartsWith("http://".ToUpper) Then
+            If Not txtSiteURL.Text.ToUpper.StartsWith("http://".ToUpper) AndAlso Not txtSiteURL.Text.ToUpper.StartsWith("https://".ToUpper) Then
                 txtSiteURL.Text = "http://" & txtSiteURL.Text
             End If
             feedInfoCollection = Web20Tools.Feed.Atom.AtomFeed.Discover(New Uri(txtSiteURL.Text))

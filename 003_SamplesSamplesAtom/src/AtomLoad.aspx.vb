@@ -72,7 +72,7 @@ Public Class AtomLoad
                 txtURL.Enabled = False
                 txtURL.Text = stringManager.GetString("strHttp")
             Else
-                If Not txtURL.Text.ToUpper.StartsWith("http://".ToUpper) Then txtURL.Text = "http://" & txtURL.Text
+                If Not txtURL.Text.ToUpper.StartsWith("http://".ToUpper) AndAlso Not txtURL.Text.ToUpper.StartsWith("https://".ToUpper) Then txtURL.Text = "http://" & txtURL.Text
 
                 myFeed = AtomFeed.Load(txtURL.Text)
                 txtURL.Enabled = True

@@ -95,7 +95,7 @@ Public Class AtomProtected
                 txtUrl.Enabled = False
                 txtUrl.Text = stringManager.GetString("strHttp")
             Else
-                If Not txtUrl.Text.ToUpper.StartsWith("http://".ToUpper) Then
+                If Not txtUrl.Text.ToUpper.StartsWith("http://".ToUpper) AndAlso Not txtUrl.Text.ToUpper.StartsWith("https://".ToUpper) Then
                     txtUrl.Text = "http://" & txtUrl.Text
                 End If
                 If CType(rdEnterUrl, CheckBox).Checked Then

@@ -75,7 +75,7 @@ Public Class AtomStream
                 "", "<script language='javascript'>window.open('AtomShowStream.aspx?url=" + ddlURL.SelectedValue + "');</script>")
 
             Else
-                If Not txtURL.Text.ToUpper.StartsWith("http://".ToUpper) Then
+                If Not txtURL.Text.ToUpper.StartsWith("http://".ToUpper) AndAlso Not txtURL.Text.ToUpper.StartsWith("https://".ToUpper) Then
                     txtURL.Text = "http://" + txtURL.Text
                 End If
                 feed = AtomFeed.Load(txtURL.Text)

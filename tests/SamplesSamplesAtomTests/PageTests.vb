@@ -43,6 +43,16 @@ Public Class PageTests
         End If
     End Sub
 
+    ' AtomConvert.Convert loads a typed https address as typed (the feed host has no TLS, so the load fails).
+    <Fact>
+    Public Sub ConvertKeepsATypedHttpsAddress()
+        Dim page = NewPage(GetType(AtomConvert))
+        Ctl(Of RadioButton)(page, "rdEnterUrl").Checked = True
+        Ctl(Of TextBox)(page, "txtURL").Text = "https://127.0.0.1:8082/atom10.xml"
+        Assert.Throws(Of Reflection.TargetInvocationException)(Sub() Run(page, "Convert"))
+        Assert.Equal("https://127.0.0.1:8082/atom10.xml", Ctl(Of TextBox)(page, "txtURL").Text)
+    End Sub
+
     ' AtomFeedDataset.saveAtom03/saveAtom10 on the rows of the feed query and the entries query.
     <Theory>
     <InlineData("saveAtom03", GetType(AtomFeed03))>
@@ -102,7 +112,7 @@ Public Class PageTests
         Assert.Equal(kept, Run(page, "ApplyConstraint", entry))
     End Sub
 
-    ' AtomCombine's list of addresses to aggregate: a sample, a typed address, then one removed.
+    ' AtomCombine's list of addresses to aggregate: a sample, typed addresses (without "http://", with "https://"), then one removed.
     <Fact>
     Public Sub AddressesAreAddedAndRemoved()
         Dim page = NewPage(GetType(AtomCombine))
@@ -115,11 +125,13 @@ Public Class PageTests
         Ctl(Of RadioButton)(page, "rdtxt").Checked = True
         typed.Text = "127.0.0.1:8082/atom03.xml"
         Run(page, "btnAddUrls_Click", Nothing, EventArgs.Empty)
-        Assert.Equal({"http://127.0.0.1:8082/atom10.xml", "http://127.0.0.1:8082/atom03.xml"}, list.Items.Cast(Of ListItem)().Select(Function(i) i.Value))
         Assert.Equal("http://", typed.Text)
+        typed.Text = "https://127.0.0.1:8082/atom03.xml"
+        Run(page, "btnAddUrls_Click", Nothing, EventArgs.Empty)
+        Assert.Equal({"http://127.0.0.1:8082/atom10.xml", "http://127.0.0.1:8082/atom03.xml", "https://127.0.0.1:8082/atom03.xml"}, list.Items.Cast(Of ListItem)().Select(Function(i) i.Value))
         list.SelectedIndex = 0
         Run(page, "btnRemove_Click", Nothing, EventArgs.Empty)
-        Assert.Equal({"http://127.0.0.1:8082/atom03.xml"}, list.Items.Cast(Of ListItem)().Select(Function(i) i.Value))
+        Assert.Equal({"http://127.0.0.1:8082/atom03.xml", "https://127.0.0.1:8082/atom03.xml"}, list.Items.Cast(Of ListItem)().Select(Function(i) i.Value))
     End Sub
 
 End Class
