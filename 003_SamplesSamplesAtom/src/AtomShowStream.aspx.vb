@@ -4,7 +4,7 @@ Public Class AtomShowStream
 
     '-------------------------------------------------------------------------
     ' We see if the page is loading for the first time and then if Request has
-    ' a url, we load the feed, cast it appropriately by its AtomVersion 
+    ' an http or https url, we load the feed, cast it appropriately by its AtomVersion 
     ' and use Save() to send the feed to the client.
     '-------------------------------------------------------------------------
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
@@ -12,7 +12,8 @@ Public Class AtomShowStream
         License.LoadLicense()
         Response.ContentType = "application/xml"
 
-        If Not IsPostBack AndAlso Request.QueryString("url") IsNot Nothing Then
+        Dim feedUri As Uri = Nothing
+        If Not IsPostBack AndAlso Request.QueryString("url") IsNot Nothing AndAlso Uri.TryCreate(Request.QueryString("url"), UriKind.Absolute, feedUri) AndAlso (feedUri.Scheme = Uri.UriSchemeHttp OrElse feedUri.Scheme = Uri.UriSchemeHttps) Then
 
             Try
 
