@@ -24,9 +24,9 @@ function ShowError() {
 <p><asp:Label id="lblCreated" runat="server" /> <asp:HyperLink id="hlOpenXMLtop" runat="server" /></p>
 <table>
 <tr><td>Version:</td><td><asp:DropDownList id="ddlVersions" runat="server" /></td></tr>
-<tr><td>Connection string:</td><td><asp:TextBox id="txtConnection" runat="server" Columns="80" /></td></tr>
-<tr><td>Feed query:</td><td><asp:TextBox id="txtFeedQuery" runat="server" Columns="80" /></td></tr>
-<tr><td>Entries query:</td><td><asp:TextBox id="txtEntriesQuery" runat="server" Columns="80" /></td></tr>
+<tr><td>Connection string:</td><td><asp:TextBox id="txtConnection" runat="server" Columns="80" ReadOnly="true" /></td></tr>
+<tr><td>Feed query:</td><td><asp:TextBox id="txtFeedQuery" runat="server" Columns="80" ReadOnly="true" /></td></tr>
+<tr><td>Entries query:</td><td><asp:TextBox id="txtEntriesQuery" runat="server" Columns="80" ReadOnly="true" /></td></tr>
 <tr><td></td><td><asp:Button id="btnSave" runat="server" Text="Create" /></td></tr>
 </table>
 <p><asp:Label id="lblMsg" runat="server" ForeColor="Red" />

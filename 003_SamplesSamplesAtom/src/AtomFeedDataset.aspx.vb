@@ -67,26 +67,27 @@ Public Class AtomFeedDataset : Inherits Page
         'get DataAdapter - dsFeed and dsEntry - Data set for the FeedDS and EntryDS
         Try
             License.LoadLicense()
-            Dim connection As SqlConnection = New SqlConnection(Me.txtConnection.Text)
-            connection.Open()
-            'Get the Feed Attributes
-            'Get the Entries - we put this in a dataset - which we will use to populate
-            'DataAdapter - Data set for FeedDS
-            Dim objAdapter As New SqlDataAdapter(Me.txtFeedQuery.Text, connection)
-            Dim dsFeed As New DataSet()
-            dsFeed.Locale = System.Globalization.CultureInfo.InvariantCulture()
-            objAdapter.Fill(dsFeed)
-            ''DataAdapter - Data set for EntryDS
-            objAdapter = New SqlDataAdapter(Me.txtEntriesQuery.Text, connection)
-            Dim dsEntry As New DataSet()
-            dsEntry.Locale = System.Globalization.CultureInfo.InvariantCulture()
-            objAdapter.Fill(dsEntry)
+            Using connection As SqlConnection = New SqlConnection(stringManager.GetString("strConnectionString"))
+                connection.Open()
+                'Get the Feed Attributes
+                'Get the Entries - we put this in a dataset - which we will use to populate
+                'DataAdapter - Data set for FeedDS
+                Dim objAdapter As New SqlDataAdapter(stringManager.GetString("strFeedQuery"), connection)
+                Dim dsFeed As New DataSet()
+                dsFeed.Locale = System.Globalization.CultureInfo.InvariantCulture()
+                objAdapter.Fill(dsFeed)
+                ''DataAdapter - Data set for EntryDS
+                objAdapter = New SqlDataAdapter(stringManager.GetString("strEntryQuery"), connection)
+                Dim dsEntry As New DataSet()
+                dsEntry.Locale = System.Globalization.CultureInfo.InvariantCulture()
+                objAdapter.Fill(dsEntry)
 
-            If (ddlVersions.SelectedItem.Text.Equals("Atom 1.0")) Then
-                saveAtom10(dsFeed, dsEntry)
-            Else
-                saveAtom03(dsFeed, dsEntry)
-            End If
+                If (ddlVersions.SelectedItem.Text.Equals("Atom 1.0")) Then
+                    saveAtom10(dsFeed, dsEntry)
+                Else
+                    saveAtom03(dsFeed, dsEntry)
+                End If
+            End Using
             hlViewError.Text = stringManager.GetString("strBlank")
             hlViewError.NavigateUrl = stringManager.GetString("strBlank")
             lblError.Text = stringManager.GetString("strBlank")
