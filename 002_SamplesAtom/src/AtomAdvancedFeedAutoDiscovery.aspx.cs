@@ -74,7 +74,7 @@ namespace Samples.Atom
             {
                 License.LoadLicense();
                 if (!(this.chkRestrict.Checked)) isRestricted = false;
-                if (!this.txtSiteURL.Text.ToUpper().StartsWith("http://".ToUpper()))
+                if (!this.txtSiteURL.Text.ToUpper().StartsWith("http://".ToUpper()) && !this.txtSiteURL.Text.ToUpper().StartsWith("https://".ToUpper()))
                     this.txtSiteURL.Text = "http://" + this.txtSiteURL.Text;
                 feedInfo = AtomFeed.Discover(new Uri(this.txtSiteURL.Text), true, isRestricted);
                 this.hlViewError.Text = stringManager.GetString("strBlank");

@@ -141,14 +141,14 @@ namespace Samples.Atom
 				
 				AtomLink link = new AtomLink();
 				
-				if(!txtchLink.Text.ToUpper().StartsWith("http://".ToUpper())) 
+				if(!txtchLink.Text.ToUpper().StartsWith("http://".ToUpper()) && !txtchLink.Text.ToUpper().StartsWith("https://".ToUpper())) 
 				{
 					this.txtchLink.Text="http://" + this.txtchLink.Text;
 				}
 				link.HRef = new FeedUri(txtchLink.Text);
 				aggregatedFeed.Links.Add(link);
                 
-				if(!this.txtchFeedId.Text.ToUpper().StartsWith("http://".ToUpper()))
+				if(!this.txtchFeedId.Text.ToUpper().StartsWith("http://".ToUpper()) && !this.txtchFeedId.Text.ToUpper().StartsWith("https://".ToUpper()))
 				{
 					this.txtchFeedId.Text="http://" + this.txtchFeedId.Text;
 				}
@@ -240,7 +240,7 @@ namespace Samples.Atom
 			else if(this.rdtxt.Checked)
 			{
 				
-				if(!this.txtEnterUrl.Text.ToUpper().StartsWith("http://".ToUpper())) 
+				if(!this.txtEnterUrl.Text.ToUpper().StartsWith("http://".ToUpper()) && !this.txtEnterUrl.Text.ToUpper().StartsWith("https://".ToUpper())) 
 				{
 					this.txtEnterUrl.Text="http://" + this.txtEnterUrl.Text;
 				}

@@ -133,11 +133,11 @@ namespace Samples.Atom
                 AtomContentConstruct atomContentConstruct = new AtomContentConstruct("title", txtFeedTitle.Text);
                 atomFeed.Title = atomContentConstruct;
                 AtomLink atomLink = new AtomLink();
-                if (!txtFeedLinkHref.Text.ToUpper().StartsWith("http://".ToUpper()))
+                if (!txtFeedLinkHref.Text.ToUpper().StartsWith("http://".ToUpper()) && !txtFeedLinkHref.Text.ToUpper().StartsWith("https://".ToUpper()))
                     txtFeedLinkHref.Text = "http://" + txtFeedLinkHref.Text;
                 atomLink.HRef = new FeedUri(txtFeedLinkHref.Text);
                 atomFeed.Links.Add(atomLink);
-                if (!txtFeedId.Text.ToUpper().StartsWith("http://".ToUpper()))
+                if (!txtFeedId.Text.ToUpper().StartsWith("http://".ToUpper()) && !txtFeedId.Text.ToUpper().StartsWith("https://".ToUpper()))
                     txtFeedId.Text = "http://" + txtFeedId.Text;
                 atomFeed.Id = new FeedUri(txtFeedId.Text);
                 AtomDateConstruct modified03 = new AtomDateConstruct();
@@ -150,7 +150,7 @@ namespace Samples.Atom
                 AtomContentConstruct atomEntryContentConstruct = new AtomContentConstruct("title", txtEntryTitle.Text);
                 atomEntry.Title = atomEntryContentConstruct;
                 AtomLink atomEntryLink = new AtomLink();
-                if (!txtEntryLinkHref.Text.ToUpper().StartsWith("http://".ToUpper()))
+                if (!txtEntryLinkHref.Text.ToUpper().StartsWith("http://".ToUpper()) && !txtEntryLinkHref.Text.ToUpper().StartsWith("https://".ToUpper()))
                     txtEntryLinkHref.Text = "http://" + txtEntryLinkHref.Text;
                 atomEntryLink.HRef = new FeedUri(txtEntryLinkHref.Text);
                 atomEntry.Links.Add(atomEntryLink);
@@ -221,11 +221,11 @@ namespace Samples.Atom
                 AtomEntry10 atomEntry = new AtomEntry10();
                 AtomContentConstruct atomContentConstruct = new AtomContentConstruct("title", txtFeedTitle.Text);
                 atomFeed.Title = atomContentConstruct;
-                if (!txtFeedId.Text.ToUpper().StartsWith("http://".ToUpper()))
+                if (!txtFeedId.Text.ToUpper().StartsWith("http://".ToUpper()) && !txtFeedId.Text.ToUpper().StartsWith("https://".ToUpper()))
                     txtFeedId.Text = "http://" + txtFeedId.Text;
                 atomFeed.Id = new FeedUri(txtFeedId.Text);
                 AtomLink atomFeedLink = new AtomLink();
-                if (!txtFeedLinkHref.Text.ToUpper().StartsWith("http://".ToUpper()))
+                if (!txtFeedLinkHref.Text.ToUpper().StartsWith("http://".ToUpper()) && !txtFeedLinkHref.Text.ToUpper().StartsWith("https://".ToUpper()))
                     txtFeedLinkHref.Text = "http://" + txtFeedLinkHref.Text;
                 atomFeedLink.HRef = new FeedUri(txtFeedLinkHref.Text);
                 atomFeed.Links.Add(atomFeedLink);
@@ -237,13 +237,13 @@ namespace Samples.Atom
                 AtomContentConstruct atomEntryContentConstruct = new AtomContentConstruct("title", txtEntryTitle.Text);
                 atomEntry.Title = atomEntryContentConstruct;
                 AtomLink atomEntryLink = new AtomLink();
-                if (!txtEntryLinkHref.Text.ToUpper().StartsWith("http://".ToUpper()))
+                if (!txtEntryLinkHref.Text.ToUpper().StartsWith("http://".ToUpper()) && !txtEntryLinkHref.Text.ToUpper().StartsWith("https://".ToUpper()))
                     txtEntryLinkHref.Text = "http://" + txtEntryLinkHref.Text;
                 atomEntryLink.HRef = new FeedUri(txtEntryLinkHref.Text);
                 atomEntry.Links.Add(atomEntryLink);
                 AtomDateConstruct modified = new AtomDateConstruct("updated", Convert.ToDateTime(txtEntryModified.Text, System.Globalization.CultureInfo.CurrentCulture));
                 atomEntry.Updated = modified;
-                if (!txtEntryId.Text.ToUpper().StartsWith("http://".ToUpper()))
+                if (!txtEntryId.Text.ToUpper().StartsWith("http://".ToUpper()) && !txtEntryId.Text.ToUpper().StartsWith("https://".ToUpper()))
                     txtEntryId.Text = "http://" + txtEntryId.Text;
                 atomEntry.Id = new FeedUri(txtEntryId.Text);
                 atomFeed.Entries.Add(atomEntry);

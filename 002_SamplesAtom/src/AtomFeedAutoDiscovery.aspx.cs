@@ -85,7 +85,7 @@ namespace Samples.Atom{
 			try{
 				License.LoadLicense();
 
-				if(! txtSiteURL.Text.ToUpper().StartsWith("http://".ToUpper())){
+				if(! txtSiteURL.Text.ToUpper().StartsWith("http://".ToUpper()) && ! txtSiteURL.Text.ToUpper().StartsWith("https://".ToUpper())){
 					txtSiteURL.Text = "http://" + txtSiteURL.Text;
 				}				
 

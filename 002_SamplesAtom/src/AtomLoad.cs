@@ -86,8 +86,8 @@ namespace Samples.Atom {
                     txtURL.Text = stringManager.GetString("strHttp");
                 } else {
                     
-                    //If the entered URL does not have http:// prepend it
-                    if(!txtURL.Text.ToUpper().StartsWith(("http://").ToUpper())) {
+                    //If the entered URL has neither http:// nor https:// prepend http://
+                    if(!txtURL.Text.ToUpper().StartsWith(("http://").ToUpper()) && !txtURL.Text.ToUpper().StartsWith(("https://").ToUpper())) {
                         txtURL.Text = "http://" + txtURL.Text;
                     }
                     

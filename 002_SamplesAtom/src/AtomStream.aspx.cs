@@ -106,9 +106,9 @@ namespace Samples.Atom
 				}
 				else
 				{
-					//To check whether the URL begins with 'http://'
-					//If not append 'http://' to the beginning of the URL
-					if(! txtURL.Text.ToUpper().StartsWith("http://".ToUpper()))
+					//To check whether the URL begins with 'http://' or 'https://'
+					//If neither, append 'http://' to the beginning of the URL
+					if(! txtURL.Text.ToUpper().StartsWith("http://".ToUpper()) && ! txtURL.Text.ToUpper().StartsWith("https://".ToUpper()))
 					{
 						//Append 'http://' to the beginning of the URL
 						//to successfully open the URL separately

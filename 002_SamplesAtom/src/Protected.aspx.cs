@@ -1050,7 +1050,7 @@ namespace Samples.Atom
             else if(rdEnterUrl.Checked == true)
             {
                //Validating the entered Url with proper Username and password
-               if(!(txtUrl.Text.ToUpper().StartsWith("http://".ToUpper())))
+               if(!(txtUrl.Text.ToUpper().StartsWith("http://".ToUpper())) && !(txtUrl.Text.ToUpper().StartsWith("https://".ToUpper())))
                {
                   txtUrl.Text = "http://" + txtUrl.Text;
                }
