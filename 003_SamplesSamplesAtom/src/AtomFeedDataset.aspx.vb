@@ -194,6 +194,7 @@ Public Class AtomFeedDataset : Inherits Page
             hlOpenXMLtop.Text = stringManager.GetString("strBlank")
             lblMsg.Text = stringManager.GetString("strErrorCreating")
             Session("AtomFeed") = Nothing
+            Throw
         End Try
     End Sub
 
@@ -278,6 +279,7 @@ Public Class AtomFeedDataset : Inherits Page
             hlOpenXMLtop.Text = stringManager.GetString("strBlank")
             lblMsg.Text = stringManager.GetString("strErrorCreating")
             Session("AtomFeed") = Nothing
+            Throw
         End Try
     End Sub
 
