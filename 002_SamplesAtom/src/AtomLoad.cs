@@ -631,19 +631,18 @@ namespace Samples.Atom {
                         }
                     }
                 }
-                if(entry.Contributors == null) {
-                    break;
-                }
-                foreach(AtomPersonConstruct personConstruct in entry.Contributors) {
-                    insertDataRow("Contribute", "", "");
-                    if(personConstruct.Name.Length > 0) {
-                        insertDataRow("", "Name", HttpUtility.HtmlEncode(personConstruct.Name));
-                    }
-                    if(personConstruct.Uri != DefaultValues.FeedUri) {
-                        insertDataRow("", "Url", XMLEncoding(personConstruct.Uri.AbsoluteUri));
-                    }
-                    if(personConstruct.Email.Length > 0) {
-                        insertDataRow("", "Email", XMLEncoding(personConstruct.Email));
+                if(entry.Contributors != null) {
+                    foreach(AtomPersonConstruct personConstruct in entry.Contributors) {
+                        insertDataRow("Contribute", "", "");
+                        if(personConstruct.Name.Length > 0) {
+                            insertDataRow("", "Name", HttpUtility.HtmlEncode(personConstruct.Name));
+                        }
+                        if(personConstruct.Uri != DefaultValues.FeedUri) {
+                            insertDataRow("", "Url", XMLEncoding(personConstruct.Uri.AbsoluteUri));
+                        }
+                        if(personConstruct.Email.Length > 0) {
+                            insertDataRow("", "Email", XMLEncoding(personConstruct.Email));
+                        }
                     }
                 }
                 if(entry.Updated != null) {

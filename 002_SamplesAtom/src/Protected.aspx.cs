@@ -763,29 +763,27 @@ namespace Samples.Atom
             }
                   
 
-            if(atomEntry10.Contributors == null)
+            if(atomEntry10.Contributors != null)
             {
-               break;
-            }
-
-            foreach(AtomPersonConstruct atomContributors in atomEntry10.Contributors)
-            {
-               insertDataRow("Contribute", "", "");
-               if(atomContributors.Name.Length != 0)
+               foreach(AtomPersonConstruct atomContributors in atomEntry10.Contributors)
                {
-                  insertDataRow("", "Name", HttpUtility.HtmlEncode(atomContributors.Name));
-               }
+                  insertDataRow("Contribute", "", "");
+                  if(atomContributors.Name.Length != 0)
+                  {
+                     insertDataRow("", "Name", HttpUtility.HtmlEncode(atomContributors.Name));
+                  }
                      
-               if(atomContributors.Uri != DefaultValues.FeedUri)
-               {
-                  insertDataRow("", "Url", XMLEncoding(atomContributors.Uri.AbsoluteUri));
-               }
+                  if(atomContributors.Uri != DefaultValues.FeedUri)
+                  {
+                     insertDataRow("", "Url", XMLEncoding(atomContributors.Uri.AbsoluteUri));
+                  }
                   
-               if(atomContributors.Email.Length != 0)
-               {
-                  insertDataRow("", "Email", XMLEncoding(atomContributors.Email));
-               }
+                  if(atomContributors.Email.Length != 0)
+                  {
+                     insertDataRow("", "Email", XMLEncoding(atomContributors.Email));
+                  }
                   
+               }
             }
 
             if(atomEntry10.Updated != null)
