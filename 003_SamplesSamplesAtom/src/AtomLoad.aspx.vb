@@ -463,13 +463,14 @@ Public Class AtomLoad
                 Next
             End If
 
-            If entry.Contributors Is Nothing Then Exit For
-            For Each contributor As AtomPersonConstruct In entry.Contributors
-                insertDataRow("Contribute", "", "")
-                If contributor.Name.Length Then insertDataRow("", "Name", contributor.Name)
-                If contributor.Uri IsNot DefaultValues.FeedUri Then insertDataRow("", "Url", XMLEncoding(contributor.Uri.AbsoluteUri))
-                If contributor.Email.Length Then insertDataRow("", "Email", XMLEncoding(contributor.Email))
-            Next
+            If entry.Contributors IsNot Nothing Then
+                For Each contributor As AtomPersonConstruct In entry.Contributors
+                    insertDataRow("Contribute", "", "")
+                    If contributor.Name.Length Then insertDataRow("", "Name", contributor.Name)
+                    If contributor.Uri IsNot DefaultValues.FeedUri Then insertDataRow("", "Url", XMLEncoding(contributor.Uri.AbsoluteUri))
+                    If contributor.Email.Length Then insertDataRow("", "Email", XMLEncoding(contributor.Email))
+                Next
+            End If
 
             If entry.Updated IsNot Nothing Then insertDataRow("Updated", "", ParseDate(entry.Updated))
             If entry.Id IsNot DefaultValues.FeedUri AndAlso entry.Id.AbsoluteUri.Length Then insertDataRow("Id", "", XMLEncoding(entry.Id.AbsoluteUri))

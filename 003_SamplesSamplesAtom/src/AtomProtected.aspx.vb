@@ -612,21 +612,20 @@ Public Class AtomProtected
                     End If
                 Next
             End If
-            If entry.Contributors Is Nothing Then
-                Exit For
+            If entry.Contributors IsNot Nothing Then
+                For Each fcontributor As AtomPersonConstruct In entry.Contributors
+                    insertDataRow("Contribute", "", "")
+                    If fcontributor.Name.Length <> 0 Then
+                        insertDataRow("", "Name", fcontributor.Name)
+                    End If
+                    If fcontributor.Uri IsNot DefaultValues.FeedUri Then
+                        insertDataRow("", "Url", XMLEncoding(fcontributor.Uri.AbsoluteUri))
+                    End If
+                    If fcontributor.Email.Length <> 0 Then
+                        insertDataRow("", "Email", XMLEncoding(fcontributor.Email))
+                    End If
+                Next
             End If
-            For Each fcontributor As AtomPersonConstruct In entry.Contributors
-                insertDataRow("Contribute", "", "")
-                If fcontributor.Name.Length <> 0 Then
-                    insertDataRow("", "Name", fcontributor.Name)
-                End If
-                If fcontributor.Uri IsNot DefaultValues.FeedUri Then
-                    insertDataRow("", "Url", XMLEncoding(fcontributor.Uri.AbsoluteUri))
-                End If
-                If fcontributor.Email.Length <> 0 Then
-                    insertDataRow("", "Email", XMLEncoding(fcontributor.Email))
-                End If
-            Next
             If entry.Updated IsNot Nothing Then
                 insertDataRow("Updated", "", ParseDate(entry.Updated))
             End If
