@@ -551,7 +551,7 @@ Public Class AtomLoad
     ' This function replaces the XML entities in the string passed and removes line breaks
     Private Function XMLEncoding(ByVal stitle As String) As String
         Dim sEncodeTitle As StringBuilder = New StringBuilder(stitle)
-        sEncodeTitle.Replace("&amp;", "").Replace("&apos;", "'").Replace("&quot;", Chr(34)).Replace("&lt;", "<").Replace("&gt;", ">").Replace(Chr(10), "").Replace(Chr(13), "")
+        sEncodeTitle.Replace("&apos;", "'").Replace("&quot;", Chr(34)).Replace("&lt;", "<").Replace("&gt;", ">").Replace(Chr(10), "").Replace(Chr(13), "").Replace("&amp;", "&")
         Return sEncodeTitle.ToString.Trim
     End Function
     'This function converts DateTime to string with timezone info as per the Atom Standard 

@@ -758,7 +758,7 @@ Public Class AtomProtected
 
     Private Function XMLEncoding(ByVal stitle As String) As String
         Dim strBuilder As New System.Text.StringBuilder(stitle)
-        strBuilder.Replace("&amp;", "&").Replace("&apos;", "'").Replace("&quot;", """").Replace("&lt;", "<").Replace("&gt;", ">").Replace(vbLf, "").Replace(vbCr, "")
+        strBuilder.Replace("&apos;", "'").Replace("&quot;", """").Replace("&lt;", "<").Replace("&gt;", ">").Replace(vbLf, "").Replace(vbCr, "").Replace("&amp;", "&")
         Return strBuilder.ToString.Trim
     End Function
 
