@@ -746,7 +746,7 @@ namespace Samples.Atom {
         private string XMLEncoding(string stitle) {
             System.Text.StringBuilder sxml;
             sxml = new System.Text.StringBuilder(stitle);
-            sxml.Replace("&amp;", "").Replace("&apos;", "'").Replace("&quot;", "\"").Replace("&lt;", "<").Replace("&gt;", ">").Replace("\n", "").Replace("\r", "");
+            sxml.Replace("&apos;", "'").Replace("&quot;", "\"").Replace("&lt;", "<").Replace("&gt;", ">").Replace("\n", "").Replace("\r", "").Replace("&amp;", "&");
             return HttpUtility.HtmlEncode(sxml.ToString().Trim());
         }
        

@@ -1015,7 +1015,7 @@ namespace Samples.Atom
       private string XMLEncoding(string stitle)
       {
          StringBuilder strCheck = new StringBuilder(stitle);
-         strCheck.Replace("&amp;","").Replace("&apos;","'").Replace("&quot;","\"").Replace("&lt;","<").Replace("&gt;",">").Replace("\n","").Replace("\r","");
+         strCheck.Replace("&apos;","'").Replace("&quot;","\"").Replace("&lt;","<").Replace("&gt;",">").Replace("\n","").Replace("\r","").Replace("&amp;","&");
          stitle = strCheck.ToString().Trim();
          return HttpUtility.HtmlEncode(stitle);
       }
