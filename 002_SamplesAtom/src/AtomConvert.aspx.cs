@@ -82,6 +82,9 @@ namespace Samples.Atom
 										"return EnableDisableURLControls();");
 
 				hlViewError.Attributes.Add("OnClick", "return ShowError();");
+
+				//To add attributes to the buttons
+				LoadAttribute();
 			}
 		}
 		protected override void OnInit(EventArgs e)

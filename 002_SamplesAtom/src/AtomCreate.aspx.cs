@@ -55,8 +55,7 @@ namespace Samples.Atom
             if (!IsPostBack)
             {
 
-                this.ddlVersions.Attributes.Add("OnChange", "return clearLables();");
-                this.ddlVersions.Attributes.Add("OnChange", "return showVersionDiv();");
+                this.ddlVersions.Attributes.Add("OnChange", "clearLables(); return showVersionDiv();");
                 loadDefaultValues();
                 
                 this.fillVersions();

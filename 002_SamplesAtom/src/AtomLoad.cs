@@ -48,6 +48,7 @@ namespace Samples.Atom {
                 rdSelectUrl.Attributes.Add("OnClick", "return EnableDiableURLControls();");
                 rdEnterUrl.Attributes.Add("OnClick", "return EnableDiableURLControls();");
                 hlViewError.Attributes.Add("OnClick", "return ShowError();");
+                btnLoad.Attributes.Add("OnClick", "return checkURL();");
             }
         }
         
