@@ -111,6 +111,10 @@ namespace Samples.Atom
 			{
 				License.LoadLicense();
 				AtomFeed10 aggregatedFeed=new AtomFeed10();
+				if(!this.txtchFeedId.Text.ToUpper().StartsWith("http://".ToUpper()) && !this.txtchFeedId.Text.ToUpper().StartsWith("https://".ToUpper()))
+				{
+					this.txtchFeedId.Text="http://" + this.txtchFeedId.Text;
+				}
 				for(Int32 i =0;i<this.lbURL.Items.Count;i++)
 				{
 					AtomFeed feed = AtomFeed.Load(this.lbURL.Items[i].Value);
@@ -148,10 +152,6 @@ namespace Samples.Atom
 				link.HRef = new FeedUri(txtchLink.Text);
 				aggregatedFeed.Links.Add(link);
                 
-				if(!this.txtchFeedId.Text.ToUpper().StartsWith("http://".ToUpper()) && !this.txtchFeedId.Text.ToUpper().StartsWith("https://".ToUpper()))
-				{
-					this.txtchFeedId.Text="http://" + this.txtchFeedId.Text;
-				}
 				aggregatedFeed.Id = new FeedUri(txtchFeedId.Text);
 
 				AtomContentConstruct title = new AtomContentConstruct("title",txtchTitle.Text);
@@ -344,7 +344,7 @@ namespace Samples.Atom
 				}
 				if(chkOption=="notequals")
 				{
-					if(String.Compare(entry.Title.Content ,txtKeyword.Text.Trim(),true,CultureInfo.CurrentCulture) != 0)
+					if(String.Compare(entry.Title.Content.Trim() ,txtKeyword.Text.Trim(),true,CultureInfo.CurrentCulture) != 0)
 					{
 						return true;
 					}
