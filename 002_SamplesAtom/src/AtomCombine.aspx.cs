@@ -353,6 +353,11 @@ namespace Samples.Atom
 			}
 			if(checkItem=="content")
 			{
+				//An entry without a summary has no text that could match the keyword
+				if(entry.Summary == null)
+				{
+					return chkOption=="notequals";
+				}
 				if(chkOption=="startswith")
 				{
 					if(entry.Summary.Content.Trim().ToLower().StartsWith(txtKeyword.Text.Trim().ToLower()))

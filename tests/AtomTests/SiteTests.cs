@@ -248,6 +248,21 @@ namespace AtomTests
             Assert.Equal(kept, Call(page, "ApplyConstraint", entry));
         }
 
+        [Theory]
+        [InlineData("Contains", false)]
+        [InlineData("NotEquals", true)]
+        public void CombineFiltersTheContentOfAnEntryWithoutSummary(string option, bool kept)
+        {
+            Page page = NewPage(typeof(AtomCombine));
+            Open(page);
+            Get<DropDownList>(page, "ddlitem").SelectedValue = "Content";
+            Get<DropDownList>(page, "ddloption").SelectedValue = option;
+            Get<TextBox>(page, "txtKeyword").Text = "news";
+            AtomEntry10 entry = new AtomEntry10();
+            entry.Title = new AtomContentConstruct("title", "Atom News Today");
+            Assert.Equal(kept, Call(page, "ApplyConstraint", entry));
+        }
+
         [Fact]
         public void CombineAddsTheSampleOrTheTypedAddressAndRemovesTheSelectedOne()
         {
