@@ -48,6 +48,7 @@ Public Class AtomConvert
 
             rdSelectUrl.Attributes.Add("OnClick", "return EnableDisableURLControls();")
             rdEnterUrl.Attributes.Add("OnClick", "return EnableDisableURLControls();")
+            LoadAttribute()
 
             hlViewError.Attributes.Add("OnClick", "return ShowError();")
 

@@ -52,8 +52,7 @@ Public Class AtomCreate
         ' Without this guard every postback would reset the user's input to the defaults and
         ' add the two versions to the list again.
         If Not IsPostBack Then
-            ddlVersions.Attributes.Add("OnChange", "return clearLables();")
-            ddlVersions.Attributes.Add("OnChange", "return showVersionDiv();")
+            ddlVersions.Attributes.Add("OnChange", "clearLables(); return showVersionDiv();")
             loadDefaultValues()
             fillVersions()
 

@@ -37,6 +37,8 @@ Public Class AtomLoad
             rdEnterUrl.Attributes.Add("OnClick", "return EnableDiableURLControls();")
             'To show dynamic message while viewing the error
             hlViewError.Attributes.Add("OnClick", "return ShowError();")
+            'Check the entered URL from the first click on.
+            btnLoad.Attributes.Add("OnClick", "return checkURL();")
         End If
     End Sub
 
