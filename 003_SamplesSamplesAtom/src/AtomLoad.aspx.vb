@@ -199,6 +199,7 @@ Public Class AtomLoad
                 If additionElements.NamespaceUri.AbsoluteUri.Length Then
                     insertDataRow("", "xmlns " & additionElements.NamespacePrefix, XMLEncoding(additionElements.NamespaceUri.AbsoluteUri))
                 End If
+                Exit For
             End If
         Next
         End If
@@ -286,6 +287,7 @@ Public Class AtomLoad
                     If additionElements.NamespaceUri.AbsoluteUri.Length Then
                         insertDataRow("", "xmlns:" & additionElements.NamespacePrefix, XMLEncoding(additionElements.NamespaceUri.AbsoluteUri))
                     End If
+                    Exit For
                 End If
             Next
         End If
