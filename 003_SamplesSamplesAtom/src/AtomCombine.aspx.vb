@@ -109,6 +109,9 @@ Public Class AtomCombine
             Dim outingfeed As AtomFeed10
             Dim modfeed As AtomFeed10
             outingfeed = New AtomFeed10
+            If (Not txtchFeedId.Text.ToUpper.StartsWith("http://".ToUpper) AndAlso Not txtchFeedId.Text.ToUpper.StartsWith("https://".ToUpper)) Then
+                txtchFeedId.Text = "http://" + txtchFeedId.Text
+            End If
 
             Dim outlink As AtomLink
             Dim feed As AtomFeed
@@ -144,9 +147,6 @@ Public Class AtomCombine
 
             outingfeed.Links.Add(outlink)
 
-            If (Not txtchFeedId.Text.ToUpper.StartsWith("http://".ToUpper) AndAlso Not txtchFeedId.Text.ToUpper.StartsWith("https://".ToUpper)) Then
-                txtchFeedId.Text = "http://" + txtchFeedId.Text
-            End If
             outingfeed.Id = New FeedUri(txtchFeedId.Text)
 
 
