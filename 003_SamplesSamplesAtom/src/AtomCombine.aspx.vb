@@ -326,6 +326,10 @@ Public Class AtomCombine
 
         If (element = "content") Then
 
+            'An entry without a summary has no text that could match the keyword
+            If (entry.Summary Is Nothing) Then
+                Return operation = "notequals"
+            End If
 
             If (operation = "startswith") Then
 

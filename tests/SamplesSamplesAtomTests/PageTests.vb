@@ -112,6 +112,21 @@ Public Class PageTests
         Assert.Equal(kept, Run(page, "ApplyConstraint", entry))
     End Sub
 
+    ' An entry without a summary: the Content filter keeps it only for Not Equals.
+    <Theory>
+    <InlineData("Contains", False)>
+    <InlineData("NotEquals", True)>
+    Public Sub FilterTakesAnEntryWithoutSummary(ByVal operation As String, ByVal kept As Boolean)
+        Dim page = NewPage(GetType(AtomCombine))
+        Run(page, "FillUrls")
+        Ctl(Of DropDownList)(page, "ddlitem").SelectedValue = "Content"
+        Ctl(Of DropDownList)(page, "ddloption").SelectedValue = operation
+        Ctl(Of TextBox)(page, "txtKeyword").Text = "news"
+        Dim entry As New AtomEntry10()
+        entry.Title = New AtomContentConstruct("title", "Atom News Today")
+        Assert.Equal(kept, Run(page, "ApplyConstraint", entry))
+    End Sub
+
     ' AtomCombine's list of addresses to aggregate: a sample, typed addresses (without "http://", with "https://"), then one removed.
     <Fact>
     Public Sub AddressesAreAddedAndRemoved()
