@@ -29,6 +29,6 @@ mono "$RUNNER" tests/AtomTests/bin/AtomTests.dll tests/SamplesSamplesAtomTests/b
 total=0; failed=0; skipped=0
 while read -r t e f s; do
   total=$((total + t)); failed=$((failed + f + e)); skipped=$((skipped + s))
-done < <(sed -n 's/.*Total: \([0-9]*\), Errors: \([0-9]*\), Failed: \([0-9]*\), Skipped: \([0-9]*\).*/\1 \2 \3 \4/p' "$RESULTS")
+done < <(sed -n 's/.*Total: *\([0-9]*\), Errors: *\([0-9]*\), Failed: *\([0-9]*\), Skipped: *\([0-9]*\).*/\1 \2 \3 \4/p' "$RESULTS")
 echo "$((total - failed - skipped)) passed, $failed failed, $skipped skipped"
 [ "$total" -gt 0 ] && [ "$failed" -eq 0 ] && [ "$status" -eq 0 ]
