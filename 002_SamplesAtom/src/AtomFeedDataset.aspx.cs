@@ -410,6 +410,8 @@ namespace Samples.Atom
 				hlViewError.NavigateUrl = "#";
 
 				lblError.Text = e.Message;
+
+				throw;
 			}
 		}
 
@@ -602,6 +604,8 @@ namespace Samples.Atom
 					stringManager.GetString("strErrorCreating");
 					
 				Session["AtomFeed"] = null;
+
+				throw;
 			}
 		}
 	}
