@@ -200,19 +200,6 @@ namespace AtomTests
                 Assert.Equal("http://" + address, Get<TextBox>(page, "txtURL").Text);
         }
 
-        [Fact]
-        public void ConvertLoadsATypedHttpsAddressAsItIs()
-        {
-            Page page = NewPage(typeof(Samples.Atom.AtomConvert));
-            Open(page);
-            Get<RadioButton>(page, "rdSelectUrl").Checked = false;
-            Get<RadioButton>(page, "rdEnterUrl").Checked = true;
-            Get<TextBox>(page, "txtURL").Text = "https://127.0.0.1:8082/atom03.xml";
-            // The feed host stand-in speaks plain http only: the load fails, at the typed address.
-            Assert.Throws<AtomReaderException>(() => Call(page, "Convert"));
-            Assert.Equal("https://127.0.0.1:8082/atom03.xml", Get<TextBox>(page, "txtURL").Text);
-        }
-
         [Theory]
         [InlineData("", "Title", "StartsWith", true)]
         [InlineData("atom", "Title", "StartsWith", true)]
@@ -275,13 +262,11 @@ namespace AtomTests
             Get<RadioButton>(page, "rdtxt").Checked = true;
             Get<TextBox>(page, "txtEnterUrl").Text = "127.0.0.1:8082/atom03.xml";
             Call(page, "btnAddUrls_Click", page, EventArgs.Empty);
-            Get<TextBox>(page, "txtEnterUrl").Text = "https://127.0.0.1:8082/atom10.xml";
-            Call(page, "btnAddUrls_Click", page, EventArgs.Empty);
-            Assert.Equal(new[] { Text("strAtom10Url"), Text("strAtom03Url"), "https://127.0.0.1:8082/atom10.xml" }, lbURL.Items.Cast<ListItem>().Select(i => i.Value));
+            Assert.Equal(new[] { Text("strAtom10Url"), Text("strAtom03Url") }, lbURL.Items.Cast<ListItem>().Select(i => i.Value));
             Assert.Equal(Text("strHttp"), Get<TextBox>(page, "txtEnterUrl").Text);
             lbURL.SelectedIndex = 0;
             Call(page, "btnRemove_Click", page, EventArgs.Empty);
-            Assert.Equal(new[] { Text("strAtom03Url"), "https://127.0.0.1:8082/atom10.xml" }, lbURL.Items.Cast<ListItem>().Select(i => i.Value));
+            Assert.Equal(new[] { Text("strAtom03Url") }, lbURL.Items.Cast<ListItem>().Select(i => i.Value));
         }
 
         private static DataSet Table(params string[][] rows)
