@@ -8,8 +8,8 @@
 set -euo pipefail
 ROOT=$(cd "$(dirname "$0")" && pwd)
 case "${1:-}" in
-  cs) SITE="$ROOT/002_SamplesAtom/src"; PROJECT="$SITE/SamplesAtom.csproj"; PORT=8080; FASTCGI=9080 ;;
-  vb) SITE="$ROOT/003_SamplesSamplesAtom/src"; PROJECT="$SITE/SamplesSamplesAtom.vbproj"; PORT=8081; FASTCGI=9081 ;;
+  cs) SITE="$ROOT/SamplesAtom"; PROJECT="$SITE/SamplesAtom.csproj"; PORT=8080; FASTCGI=9080 ;;
+  vb) SITE="$ROOT/SamplesSamplesAtom"; PROJECT="$SITE/SamplesSamplesAtom.vbproj"; PORT=8081; FASTCGI=9081 ;;
   stubs) SITE=""; PROJECT="" ;;
   *) echo "usage: bash run.sh cs|vb|stubs" >&2; exit 2 ;;
 esac

@@ -9,7 +9,7 @@ if ! command -v mono >/dev/null || ! command -v nginx >/dev/null || ! command -v
   DEBIAN_FRONTEND=noninteractive apt-get install -y -qq mono-complete mono-fastcgi-server4 nginx-light >/dev/null
 fi
 TESTS=(tests/AtomTests/AtomTests.csproj tests/SamplesSamplesAtomTests/SamplesSamplesAtomTests.vbproj)
-for project in 001_AtomConvert/Example/AtomConvertExample.csproj 003_SamplesSamplesAtom/src/SamplesSamplesAtom.vbproj "${TESTS[@]}"; do
+for project in AtomConvert/Example/AtomConvertExample.csproj SamplesSamplesAtom/SamplesSamplesAtom.vbproj "${TESTS[@]}"; do
   dotnet build -nologo -v q "$project"
 done
 
