@@ -560,38 +560,37 @@ namespace AtomConvert
         ///<returns>returns data at date format</returns>
         private string ParseDate(AtomDateConstruct dtDate)
         {
-            // This uses the current culture, not en-US. The "s" pattern is fixed,
-            // yyyy-MM-ddTHH:mm:ss, so the date part does not vary with culture.
-            IFormatProvider enUSCulture = CultureInfo.CurrentCulture;
-            string strOffsetHour = "";
-            string strOffset = "";
+            // This uses the current culture. The "s" pattern is fixed, yyyy-MM-ddTHH:mm:ss, so the
+            // date part does not vary with culture.
+            IFormatProvider culture = CultureInfo.CurrentCulture;
+            string strUtcOffset = "";
+            string strSign = "";
             
             // The default offset is shown as "Z", with no sign.
             if (dtDate.UtcOffset == DefaultValues.UtcOffset)
-                strOffsetHour = "Z";
+                strUtcOffset = "Z";
             else
             {
                 // The last three characters of the offset text are dropped. For offset text
                 // "-05:00:00" this gives "-05:00".
-                strOffsetHour = dtDate.UtcOffset.ToString().Substring(0, dtDate.UtcOffset.ToString().Length - 3);
-                strOffset = "+";
+                strUtcOffset = dtDate.UtcOffset.ToString().Substring(0, dtDate.UtcOffset.ToString().Length - 3);
+                strSign = "+";
                 // Text that already begins with '-' carries its own sign, so '+' is added only for
                 // non-negative offsets.
-                if (strOffsetHour[0].Equals('-'))
-                    strOffset = string.Empty;
+                if (strUtcOffset[0].Equals('-'))
+                    strSign = string.Empty;
             }
 
-            string strDate = dtDate.DateTime.ToString("s", enUSCulture);
+            string strDate = dtDate.DateTime.ToString("s", culture);
             // The result has the form date, then sign, then offset, for example
             // "2004-01-01T10:00:00+05:30" or "...T10:00:00Z".
-            string strFormatedDate = string.Format(enUSCulture, "{0}{1}{2}", strDate, strOffset, strOffsetHour);
-            return strFormatedDate;
+            return string.Format(culture, "{0}{1}{2}", strDate, strSign, strUtcOffset);
         }
 
         /// <summary>
         /// Replace html entities to existing characters 
         /// </summary>
-        ///<param name="stitle">ATOM utlemeology data</param>
+        ///<param name="stitle">ATOM element data</param>
         ///<returns>returns XML encoded data</returns>
         private string XMLEncoding(string stitle)
         {

@@ -565,9 +565,8 @@ namespace AtomConvert
 			// The "s" pattern is the same in every culture, so the current culture does not change
 			// the date text.
 			String strdate=dtDate.DateTime.ToString("s",ipformatprovider);			
-			String strdateformat=string.Format(ipformatprovider,"{0}{1}{2}",
+			return string.Format(ipformatprovider,"{0}{1}{2}",
 				strdate,symbol,strUtcOffset);
-			return strdateformat;
 		}
 		#endregion Atom 1.0
 
