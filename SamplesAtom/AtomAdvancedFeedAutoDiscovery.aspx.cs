@@ -64,7 +64,7 @@ namespace Samples.Atom
 
         private void btnDiscover_Click(object sender, EventArgs e)
         {
-            Collection<FeedInfo> feedInfo = null;
+            Collection<FeedInfo> feeds = null;
             DataTable dt = new DataTable();
             dt.Locale = System.Globalization.CultureInfo.InvariantCulture;
             this.dgFeeds.DataSource = dt;
@@ -76,11 +76,11 @@ namespace Samples.Atom
                 if (!(this.chkRestrict.Checked)) isRestricted = false;
                 if (!this.txtSiteURL.Text.ToUpper().StartsWith("http://".ToUpper()) && !this.txtSiteURL.Text.ToUpper().StartsWith("https://".ToUpper()))
                     this.txtSiteURL.Text = "http://" + this.txtSiteURL.Text;
-                feedInfo = AtomFeed.Discover(new Uri(this.txtSiteURL.Text), true, isRestricted);
+                feeds = AtomFeed.Discover(new Uri(this.txtSiteURL.Text), true, isRestricted);
                 this.hlViewError.Text = stringManager.GetString("strBlank");
                 this.hlViewError.NavigateUrl = stringManager.GetString("strBlank");
                 this.lblError.Text = stringManager.GetString("strBlank");
-                if (feedInfo == null)
+                if (feeds == null)
                 {
                     this.lblMsg.Text = stringManager.GetString("strUnable");
                     this.dgFeeds.Visible = false;
@@ -121,9 +121,9 @@ namespace Samples.Atom
                 this.hlViewError.NavigateUrl = "#";
                 this.lblError.Text = ex.Message;
             }
-            if (feedInfo != null)
+            if (feeds != null)
             {
-                if (feedInfo.Count > 0)
+                if (feeds.Count > 0)
                 {
                     DataTable dtFeed = new DataTable();
                     dtFeed.Locale = System.Globalization.CultureInfo.InvariantCulture;
@@ -132,13 +132,13 @@ namespace Samples.Atom
                     dtFeed.Columns.Add("FeedTitle");
                     dtFeed.Columns.Add("FeedContent");
                     DataRow dr;
-                    foreach (FeedInfo fi in feedInfo)
+                    foreach (FeedInfo feedInfo in feeds)
                     {
                         dr = dtFeed.NewRow();
-                        dr["FeedUrl"] = HttpUtility.HtmlEncode(Convert.ToString(fi.FeedUrl));
-                        dr["FeedType"] = fi.FeedType.ToString().ToUpper();
-                        dr["FeedTitle"] = HttpUtility.HtmlEncode(Convert.ToString(fi.FeedTitle));
-                        dr["FeedContent"] = HttpUtility.HtmlEncode(Convert.ToString(fi.FeedContentType));
+                        dr["FeedUrl"] = HttpUtility.HtmlEncode(Convert.ToString(feedInfo.FeedUrl));
+                        dr["FeedType"] = feedInfo.FeedType.ToString().ToUpper();
+                        dr["FeedTitle"] = HttpUtility.HtmlEncode(feedInfo.FeedTitle);
+                        dr["FeedContent"] = HttpUtility.HtmlEncode(feedInfo.FeedContentType);
                         dtFeed.Rows.Add(dr);
                     }
                     this.dgFeeds.Visible = true;

@@ -118,19 +118,19 @@ namespace Samples.Atom
 				for(Int32 i =0;i<this.lbURL.Items.Count;i++)
 				{
 					AtomFeed feed = AtomFeed.Load(this.lbURL.Items[i].Value);
-					AtomFeed10 f1=null;
+					AtomFeed10 feed10=null;
 					if(feed.Version == AtomVersion.Atom03)
 					{
-						AtomFeed03 f = (AtomFeed03)feed;
-						f1 = f.Convert(AtomVersion.Atom10);
+						AtomFeed03 feed03 = (AtomFeed03)feed;
+						feed10 = feed03.Convert(AtomVersion.Atom10);
 					}
 					else
 					{
-						f1 = (AtomFeed10)feed;
+						feed10 = (AtomFeed10)feed;
 					}
 					
 
-					foreach(AtomEntry10 entry in f1.Entries)
+					foreach(AtomEntry10 entry in feed10.Entries)
 					{
 						if(this.ApplyConstraint(entry)==true)
 						{
@@ -161,7 +161,7 @@ namespace Samples.Atom
 				author.Name=txtchAuthor.Text;
 
 				AtomDateConstruct adc = new AtomDateConstruct();
-				adc.DateTime = Convert.ToDateTime(DateTime.Now);
+				adc.DateTime = DateTime.Now;
 				aggregatedFeed.Updated = adc;
 				aggregatedFeed.Authors.Add(author);
 				
@@ -260,20 +260,20 @@ namespace Samples.Atom
 
 		private string FilterItem()
 		{
-			string siteOption=stringManager.GetString("strBlank");
+			string checkItem=stringManager.GetString("strBlank");
 			switch (ddlitem.SelectedValue.ToLower())
 			{
 				case "title": 
-					siteOption="title";
+					checkItem="title";
 					break; 
 				case "content":
-					siteOption ="content";
+					checkItem ="content";
 					break;
 				case "link": 
-					siteOption="link";
+					checkItem="link";
 					break; 
 			}
-			return siteOption;
+			return checkItem;
 		}
 
 		private string FilterOperation()

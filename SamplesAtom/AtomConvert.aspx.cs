@@ -121,16 +121,16 @@ namespace Samples.Atom
 
 				lblError.Text = stringManager.GetString("strBlank");
 			}
-			catch(AtomReaderException apmEx)
+			catch(AtomReaderException readerEx)
 			{
-				if(apmEx.Message == stringManager.GetString("strUnlicensed"))
+				if(readerEx.Message == stringManager.GetString("strUnlicensed"))
 				{
 					lblMsg.Text = 
 						stringManager.GetString("strLicenseException");
 				}
 				else
 				{
-					lblMsg.Text = apmEx.Message;
+					lblMsg.Text = readerEx.Message;
 				}
 				lblCreated.Text = stringManager.GetString("strBlank");
 
@@ -146,7 +146,7 @@ namespace Samples.Atom
 
 				hlViewError.NavigateUrl = "#";
 
-				lblError.Text = apmEx.Message;
+				lblError.Text = readerEx.Message;
 			}
 			catch (InvalidLicenseException invlEx)
 			{
@@ -245,7 +245,7 @@ namespace Samples.Atom
 		{
 			//Declaring a string feed URL to store the selected URL value or the value entered in the text box
 			string strUrl = string.Empty;
-			bool bIsLoaded = false;
+			bool bIsConverted = false;
 
 			//Check if the radio button to select URL is checked
 			if (rdSelectUrl.Checked)
@@ -282,13 +282,13 @@ namespace Samples.Atom
 					AtomFeed10 atomObject10 = AtomFeed10.Load(strUrl);
 				
 					//Atom feed declared to store the converted Atom 1.0 format feed to Atom 0.3 format feed
-					AtomFeed03 atomTemp = (AtomFeed03) atomObject10.Convert(AtomVersion.Atom03);
-					bIsLoaded = true;
+					AtomFeed03 convertedFeed = atomObject10.Convert(AtomVersion.Atom03);
+					bIsConverted = true;
 
 					lblMsg.Text = stringManager.GetString("strBlank");
 
 					//Used to store the Atom Feed in the session state so the the feed can be vewed.
-					Session.Add("AtomFeed", atomTemp);
+					Session.Add("AtomFeed", convertedFeed);
 				}
 				else
 				{
@@ -316,13 +316,13 @@ namespace Samples.Atom
 					AtomFeed03 atomObject03 = AtomFeed03.Load(strUrl);
 					
 					//Atom feed declared to store the converted Atom 0.3 format feed to Atom 1.0 format feed
-					AtomFeed10 atomTemp = (AtomFeed10) atomObject03.Convert(AtomVersion.Atom10);	
-					bIsLoaded = true;
+					AtomFeed10 convertedFeed = atomObject03.Convert(AtomVersion.Atom10);	
+					bIsConverted = true;
 
 					lblMsg.Text = stringManager.GetString("strBlank");
 
 					//Used to store the Atom Feed in the session sate so the the feed can be vewed.
-					Session.Add("AtomFeed", atomTemp);
+					Session.Add("AtomFeed", convertedFeed);
 				}
 				else
 				{
@@ -342,7 +342,7 @@ namespace Samples.Atom
 			}
 	
 			//Check if the feed is converted
-			if(bIsLoaded)
+			if(bIsConverted)
 			{
 				lblCreated.Text = stringManager.GetString("strCreated");
 

@@ -140,8 +140,7 @@ namespace Samples.Atom
                     txtFeedId.Text = "http://" + txtFeedId.Text;
                 atomFeed.Id = new FeedUri(txtFeedId.Text);
                 AtomDateConstruct modified03 = new AtomDateConstruct();
-                DateTime modifiedDate1 = Convert.ToDateTime(txtFeedModified.Text, System.Globalization.CultureInfo.CurrentCulture);
-                modified03.DateTime = modifiedDate1;
+                modified03.DateTime = Convert.ToDateTime(txtFeedModified.Text, System.Globalization.CultureInfo.CurrentCulture);
                 atomFeed.Modified = modified03;
                 AtomPersonConstruct author = new AtomPersonConstruct();
                 author.Name = txtFeedAuthorName.Text;

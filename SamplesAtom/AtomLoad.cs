@@ -752,33 +752,27 @@ namespace Samples.Atom {
         }
        
         private string ParseDate(AtomDateConstruct dtDate) {
-            string positiveSign = string.Empty;
+            string strSign = string.Empty;
         	
-        	string sPlusMinus = string.Empty;
+        	string strUtcOffset = string.Empty;
         	
             if(dtDate.UtcOffset == DefaultValues.UtcOffset) {                   
-            	sPlusMinus = "Z";                	
+            	strUtcOffset = "Z";                	
             } else {
-                sPlusMinus = dtDate.UtcOffset.ToString().Substring(0,dtDate.UtcOffset.ToString().Length - 3);
+                strUtcOffset = dtDate.UtcOffset.ToString().Substring(0,dtDate.UtcOffset.ToString().Length - 3);
 
-                positiveSign = "+";
+                strSign = "+";
 
-			    if (sPlusMinus[0].Equals('-')) {
+			    if (strUtcOffset[0].Equals('-')) {
 
-				    positiveSign = string.Empty;
+				    strSign = string.Empty;
 			    }
             
             }
             
-		    DateTime localDateTime =  dtDate.DateTime;
-		   
-		    string s1  = localDateTime.ToString("s", System.Globalization.CultureInfo.CurrentCulture);
-		    
-		    String str;
+		    string strDateTime = dtDate.DateTime.ToString("s", System.Globalization.CultureInfo.CurrentCulture);
 
-            str = String.Format(System.Globalization.CultureInfo.CurrentCulture, "{0}{1}{2}", s1, positiveSign, sPlusMinus);
-		    
-		    return str;	
+            return String.Format(System.Globalization.CultureInfo.CurrentCulture, "{0}{1}{2}", strDateTime, strSign, strUtcOffset);
         }//End function .. ParseDate
         
         private void insertDataRow(string strTag, string strAttribute, string strValue) {

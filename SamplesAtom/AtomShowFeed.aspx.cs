@@ -26,15 +26,15 @@ namespace Samples.Atom
 					switch(objFeed.GetType().Name)
 					{
 						case "AtomFeed10":
-							AtomFeed10 AtomTemp 
+							AtomFeed10 atomFeed10 
                                 = (AtomFeed10) objFeed;
-							AtomTemp.Save(Response.OutputStream);
+							atomFeed10.Save(Response.OutputStream);
 							break;
 						
 						case "AtomFeed03":
-							AtomFeed03 AtomTemp3
+							AtomFeed03 atomFeed03
                                 = (AtomFeed03) objFeed;
-							AtomTemp3.Save(Response.OutputStream);
+							atomFeed03.Save(Response.OutputStream);
 							break;
 						
 						default:
@@ -44,7 +44,7 @@ namespace Samples.Atom
 				}
 				catch (Exception Ex)
 				{
-					Response.Write(Ex.Message.ToString());
+					Response.Write(Ex.Message);
 				}
 			}
 		}

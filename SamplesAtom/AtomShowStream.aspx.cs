@@ -36,7 +36,7 @@ namespace Samples.Atom {
 							break ;
 					}
 				}catch(Exception ex){
-					Response.Write(ex.Message.ToString()) ;
+					Response.Write(ex.Message) ;
 				}
 			}
 		}

@@ -136,7 +136,7 @@ namespace Samples.Atom
 
 				lblError.Text = stringManager.GetString("strBlank");				
 			}
-			catch (AtomReaderException deEx)
+			catch (AtomReaderException readerEx)
 			{
 				hlOpenXML.Text = stringManager.GetString("strBlank");
 				txtURL.Enabled = false;
@@ -144,7 +144,7 @@ namespace Samples.Atom
 				rdSelectUrl.Checked = true;
 				rdEnterUrl.Checked = false;
 				
-				if(deEx.Message == stringManager.GetString("strUnlicensed"))
+				if(readerEx.Message == stringManager.GetString("strUnlicensed"))
 				{
 					lblMsg.Text = 
 						stringManager.GetString("strLicenseException");
@@ -159,7 +159,7 @@ namespace Samples.Atom
 
 				hlViewError.NavigateUrl = "#";
 
-				lblError.Text = deEx.Message;
+				lblError.Text = readerEx.Message;
 			}
 			catch (InvalidLicenseException invlEx)
 			{

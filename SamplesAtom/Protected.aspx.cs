@@ -90,7 +90,7 @@ namespace Samples.Atom
          insertDataRow("", "xmlns", "http://purl.org/atom/ns#");
          if(feed03.AdditionalElements.Count > 0)
          {
-            ScopedElement additionalElement = (ScopedElement)feed03.AdditionalElements[0];
+            ScopedElement additionalElement = feed03.AdditionalElements[0];
             insertDataRow("", "xmlns " + additionalElement.NamespacePrefix, XMLEncoding(additionalElement.NamespaceUri.AbsoluteUri));
          }
          else
@@ -99,7 +99,7 @@ namespace Samples.Atom
             {
                if(atomEntry03.AdditionalElements.Count > 0)
                {
-                  ScopedElement additionalElement = (ScopedElement)atomEntry03.AdditionalElements[0];
+                  ScopedElement additionalElement = atomEntry03.AdditionalElements[0];
                   if(additionalElement.NamespaceUri.AbsoluteUri.Length == 0) 
                      break;
                   
@@ -288,7 +288,7 @@ namespace Samples.Atom
              
          if(feed10.AdditionalElements.Count > 0)
          {
-            ScopedElement additionalElement = (ScopedElement)feed10.AdditionalElements[0];
+            ScopedElement additionalElement = feed10.AdditionalElements[0];
             insertDataRow("", "xmlns " + additionalElement.NamespacePrefix, XMLEncoding(additionalElement.NamespaceUri.AbsoluteUri));
          }
          else
@@ -297,7 +297,7 @@ namespace Samples.Atom
             {
                if(atomEntry10.AdditionalElements.Count > 0)
                {
-                  ScopedElement additionalElement = (ScopedElement)atomEntry10.AdditionalElements[0];
+                  ScopedElement additionalElement = atomEntry10.AdditionalElements[0];
                   if(additionalElement.NamespaceUri.AbsoluteUri.Length == 0) 
                      break;
 
@@ -644,11 +644,11 @@ namespace Samples.Atom
 
             if(atomEntry03.AdditionalElements != null)
             {
-               foreach(ScopedElement additionaElement in atomEntry03.AdditionalElements)
+               foreach(ScopedElement additionalElement in atomEntry03.AdditionalElements)
                {
-                  if(additionaElement.NamespacePrefix.Length != 0  &&  additionaElement.Content.Length != 0)
+                  if(additionalElement.NamespacePrefix.Length != 0  &&  additionalElement.Content.Length != 0)
                   {
-                     insertDataRow("", XMLEncoding(additionaElement.NamespacePrefix) + ":" + HttpUtility.HtmlEncode(additionaElement.LocalName), XMLEncoding(additionaElement.Content));
+                     insertDataRow("", XMLEncoding(additionalElement.NamespacePrefix) + ":" + HttpUtility.HtmlEncode(additionalElement.LocalName), XMLEncoding(additionalElement.Content));
                   }
                }
 
@@ -765,22 +765,22 @@ namespace Samples.Atom
 
             if(atomEntry10.Contributors != null)
             {
-               foreach(AtomPersonConstruct atomContributors in atomEntry10.Contributors)
+               foreach(AtomPersonConstruct atomContributor in atomEntry10.Contributors)
                {
                   insertDataRow("Contribute", "", "");
-                  if(atomContributors.Name.Length != 0)
+                  if(atomContributor.Name.Length != 0)
                   {
-                     insertDataRow("", "Name", HttpUtility.HtmlEncode(atomContributors.Name));
+                     insertDataRow("", "Name", HttpUtility.HtmlEncode(atomContributor.Name));
                   }
                      
-                  if(atomContributors.Uri != DefaultValues.FeedUri)
+                  if(atomContributor.Uri != DefaultValues.FeedUri)
                   {
-                     insertDataRow("", "Url", XMLEncoding(atomContributors.Uri.AbsoluteUri));
+                     insertDataRow("", "Url", XMLEncoding(atomContributor.Uri.AbsoluteUri));
                   }
                   
-                  if(atomContributors.Email.Length != 0)
+                  if(atomContributor.Email.Length != 0)
                   {
-                     insertDataRow("", "Email", XMLEncoding(atomContributors.Email));
+                     insertDataRow("", "Email", XMLEncoding(atomContributor.Email));
                   }
                   
                }
@@ -869,19 +869,19 @@ namespace Samples.Atom
                   
             if(atomEntry10.AdditionalElements != null)
             {
-               foreach(ScopedElement additionaElement in atomEntry10.AdditionalElements)
+               foreach(ScopedElement additionalElement in atomEntry10.AdditionalElements)
                {
-                  if(additionaElement.NamespacePrefix.Length != 0)
+                  if(additionalElement.NamespacePrefix.Length != 0)
                   {
-                     if(additionaElement.Content.Length > 45)
+                     if(additionalElement.Content.Length > 45)
                      {
-                        insertDataRow(XMLEncoding(additionaElement.NamespacePrefix) , "", HttpUtility.HtmlEncode(additionaElement.LocalName));
-                        insertDataRow(XMLEncoding(additionaElement.Content), "", "");
+                        insertDataRow(XMLEncoding(additionalElement.NamespacePrefix) , "", HttpUtility.HtmlEncode(additionalElement.LocalName));
+                        insertDataRow(XMLEncoding(additionalElement.Content), "", "");
                      }
-                     else if(additionaElement.Content.Length != 0)
+                     else if(additionalElement.Content.Length != 0)
                      {
-                        insertDataRow(XMLEncoding(additionaElement.NamespacePrefix) , "", HttpUtility.HtmlEncode(additionaElement.LocalName));
-                        insertDataRow(XMLEncoding(additionaElement.Content), "", "");
+                        insertDataRow(XMLEncoding(additionalElement.NamespacePrefix) , "", HttpUtility.HtmlEncode(additionalElement.LocalName));
+                        insertDataRow(XMLEncoding(additionalElement.Content), "", "");
                      }
                   }
                }
@@ -972,18 +972,15 @@ namespace Samples.Atom
                dtDate.UtcOffset.ToString().Substring(0, dtDate.UtcOffset.ToString().Length - 3);
 
             strSign = "+";
-            char chrSign = strUtcOffset[0];
-            if (chrSign.Equals('-'))
+            if (strUtcOffset[0].Equals('-'))
             {
                strSign = string.Empty;
             }
          }
 
-         string dtDateTime = dtDate.DateTime.ToString("s", format);
-         string strDateTime = string.Format(format, 
-            "{0}{1}{2}", dtDateTime, strSign, strUtcOffset);
-         
-         return strDateTime;
+         string strDateTime = dtDate.DateTime.ToString("s", format);
+         return string.Format(format, 
+            "{0}{1}{2}", strDateTime, strSign, strUtcOffset);
       }
       /**
       <summary>
@@ -1014,9 +1011,9 @@ namespace Samples.Atom
       }
       private string XMLEncoding(string stitle)
       {
-         StringBuilder strCheck = new StringBuilder(stitle);
-         strCheck.Replace("&apos;","'").Replace("&quot;","\"").Replace("&lt;","<").Replace("&gt;",">").Replace("\n","").Replace("\r","").Replace("&amp;","&");
-         stitle = strCheck.ToString().Trim();
+         StringBuilder sbEncodeString = new StringBuilder(stitle);
+         sbEncodeString.Replace("&apos;","'").Replace("&quot;","\"").Replace("&lt;","<").Replace("&gt;",">").Replace("\n","").Replace("\r","").Replace("&amp;","&");
+         stitle = sbEncodeString.ToString().Trim();
          return HttpUtility.HtmlEncode(stitle);
       }
 
@@ -1035,7 +1032,7 @@ namespace Samples.Atom
             //Loading the Selected url in feed reading with proper Username and Password
             if(rdSelectUrl.Checked == true)
             {
-               atomFeed = AtomFeed.Load(ddlUrl.SelectedValue.ToString() , 
+               atomFeed = AtomFeed.Load(ddlUrl.SelectedValue , 
                   "feedreader", "YOUR_FEED_PASSWORD");
                //Enables the url dropdownlist box 
                ddlUrl.Enabled = true;
@@ -1132,7 +1129,7 @@ namespace Samples.Atom
             hlViewError.NavigateUrl =  "#";
             lblError.Text = ex.Message;
          }
-         catch(InvalidLicenseInfoException ele)
+         catch(InvalidLicenseInfoException licEx)
          {
             lblMsg.Text = stringManager.GetString("strInvalidLicenseInfo");
             lblFeed.Text = stringManager.GetString("strBlank");
@@ -1141,7 +1138,7 @@ namespace Samples.Atom
             dgEntry.Visible = false;
             hlViewError.Text = stringManager.GetString("strViewError");
             hlViewError.NavigateUrl =  "#";
-            lblError.Text = ele.Message;
+            lblError.Text = licEx.Message;
          }
          catch (Exception exp)
          {
