@@ -8,7 +8,7 @@ Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Imports System.Web.UI.HtmlControls
 Imports Web20Tools.Feed.Crawler
-Imports Ez = Web20Tools.ExceptionFramework
+Imports Web20Tools.ExceptionFramework
 Imports Web20Tools.Feed.Atom
 
 Public Class AtomAdvancedFeedAutoDiscovery
@@ -86,19 +86,19 @@ Public Class AtomAdvancedFeedAutoDiscovery
             End If
 
 
-        Catch ex As Ez.InvalidLicenseException
+        Catch ex As InvalidLicenseException
             dgFeeds.Visible = False
             lblMsg.Text = stringManager.GetString("strLicenseException")
             hlViewError.Text = stringManager.GetString("strViewError")
             hlViewError.NavigateUrl = "#"
             lblError.Text = ex.Message
-        Catch ex As Ez.InvalidLicenseInfoException
+        Catch ex As InvalidLicenseInfoException
             dgFeeds.Visible = False
             lblMsg.Text = stringManager.GetString("strInvalidLicenseInfo")
             hlViewError.Text = stringManager.GetString("strViewError")
             hlViewError.NavigateUrl = "#"
             lblError.Text = ex.Message
-        Catch ex As Ez.RestrictedFeatureException
+        Catch ex As RestrictedFeatureException
             dgFeeds.Visible = False
             lblMsg.Text = stringManager.GetString("strRestricted")
             hlViewError.Text = stringManager.GetString("strViewError")
@@ -143,17 +143,17 @@ Public Class AtomAdvancedFeedAutoDiscovery
 
     Private Sub dgFeeds_ItemDataBound(ByVal sender As Object, ByVal e As DataGridItemEventArgs)
         If e.Item.ItemType = ListItemType.Item OrElse e.Item.ItemType = ListItemType.AlternatingItem Then
-            CType(e.Item, TableRow).Cells(0).Text = CType(e.Item, TableRow).Cells(0).Text.Replace("/", "/ ")
-            CType(e.Item, TableRow).Cells(0).Text = CType(e.Item, TableRow).Cells(0).Text.Replace("/ / ", "//")
-            CType(e.Item, TableRow).Cells(0).Width = Unit.Percentage(50)
-            CType(e.Item, TableRow).Cells(0).BackColor = Color.Cornsilk
-            CType(e.Item, TableRow).Cells(1).Width = Unit.Percentage(5)
-            CType(e.Item, TableRow).Cells(1).ForeColor = Color.Red
-            CType(e.Item, TableRow).Cells(2).Width = Unit.Percentage(20)
-            CType(e.Item, TableRow).Cells(2).ForeColor = Color.Blue
-            CType(e.Item, TableRow).Cells(3).Text = CType(e.Item, TableRow).Cells(3).Text.Replace("/", "/ ")
-            CType(e.Item, TableRow).Cells(3).Width = Unit.Percentage(10)
-            CType(e.Item, TableRow).Cells(3).ForeColor = Color.Red
+            e.Item.Cells(0).Text = e.Item.Cells(0).Text.Replace("/", "/ ")
+            e.Item.Cells(0).Text = e.Item.Cells(0).Text.Replace("/ / ", "//")
+            e.Item.Cells(0).Width = Unit.Percentage(50)
+            e.Item.Cells(0).BackColor = Color.Cornsilk
+            e.Item.Cells(1).Width = Unit.Percentage(5)
+            e.Item.Cells(1).ForeColor = Color.Red
+            e.Item.Cells(2).Width = Unit.Percentage(20)
+            e.Item.Cells(2).ForeColor = Color.Blue
+            e.Item.Cells(3).Text = e.Item.Cells(3).Text.Replace("/", "/ ")
+            e.Item.Cells(3).Width = Unit.Percentage(10)
+            e.Item.Cells(3).ForeColor = Color.Red
         End If
     End Sub
 End Class

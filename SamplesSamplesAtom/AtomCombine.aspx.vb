@@ -106,9 +106,9 @@ Public Class AtomCombine
     Private Sub LoadFeeds()
         Try
             Call License.LoadLicense()
-            Dim outingfeed As AtomFeed10
-            Dim modfeed As AtomFeed10
-            outingfeed = New AtomFeed10
+            Dim aggregatedFeed As AtomFeed10
+            Dim feed10 As AtomFeed10
+            aggregatedFeed = New AtomFeed10
             If (Not txtchFeedId.Text.ToUpper.StartsWith("http://".ToUpper) AndAlso Not txtchFeedId.Text.ToUpper.StartsWith("https://".ToUpper)) Then
                 txtchFeedId.Text = "http://" + txtchFeedId.Text
             End If
@@ -121,22 +121,22 @@ Public Class AtomCombine
                 feed = AtomFeed.Load(lbURL.Items(i).Value)
                 If (feed.Version = AtomVersion.Atom03) Then
                     feed03 = DirectCast(feed, AtomFeed03)
-                    modfeed = feed03.Convert(AtomVersion.Atom10)
+                    feed10 = feed03.Convert(AtomVersion.Atom10)
                 Else
-                    modfeed = DirectCast(feed, AtomFeed10)
+                    feed10 = DirectCast(feed, AtomFeed10)
                 End If
 
-                For Each entry As AtomEntry10 In modfeed.Entries()
+                For Each entry As AtomEntry10 In feed10.Entries()
                     If (ApplyConstraint(entry)) Then
 
                         If (entry.Id Is Web20Tools.Feed.Atom.DefaultValues.FeedUri) Then
                             entry.Id = New FeedUri(txtchFeedId.Text)
                         End If
 
-                        outingfeed.Entries.Add(entry)
+                        aggregatedFeed.Entries.Add(entry)
                     End If
                 Next
-                Math.Min(Threading.Interlocked.Increment(i), i - 1)
+                i += 1
             End While
 
             outlink = New AtomLink()
@@ -145,25 +145,25 @@ Public Class AtomCombine
             End If
             outlink.HRef = New FeedUri(txtchLink.Text)
 
-            outingfeed.Links.Add(outlink)
+            aggregatedFeed.Links.Add(outlink)
 
-            outingfeed.Id = New FeedUri(txtchFeedId.Text)
+            aggregatedFeed.Id = New FeedUri(txtchFeedId.Text)
 
 
             Dim chtitle As AtomContentConstruct = New AtomContentConstruct("Title", txtchTitle.Text)
-            outingfeed.Title = chtitle
+            aggregatedFeed.Title = chtitle
 
 
             Dim author As AtomPersonConstruct = New AtomPersonConstruct
             author.Name = txtchAuthor.Text
 
             Dim updated As AtomDateConstruct = New AtomDateConstruct
-            updated.DateTime = System.Convert.ToDateTime(System.DateTime.Now)
-            outingfeed.Updated = updated
+            updated.DateTime = System.DateTime.Now
+            aggregatedFeed.Updated = updated
 
-            outingfeed.Authors.Add(author)
-            If (outingfeed.Entries.Count <> 0) Then
-                Session.Add("AtomFeed", outingfeed)
+            aggregatedFeed.Authors.Add(author)
+            If (aggregatedFeed.Entries.Count <> 0) Then
+                Session.Add("AtomFeed", aggregatedFeed)
                 lblCreated.Text = stringManager.GetString("strCreated")
                 lblCreatedBottom.Text = stringManager.GetString("strCreated")
                 hlOpenXML.Text = stringManager.GetString("strClick")

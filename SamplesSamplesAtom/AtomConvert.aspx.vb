@@ -170,7 +170,7 @@ Public Class AtomConvert
 
     End Sub
 
-    Private Shadows Sub Convert()
+    Private Sub Convert()
 
         Dim URL As String = String.Empty
         Dim isConverted As Boolean = False

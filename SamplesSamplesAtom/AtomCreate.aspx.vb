@@ -132,48 +132,47 @@ Public Class AtomCreate
 
             ' LoadLicense stays inside the Try so that a licence failure reaches the
             ' licence-specific Catch blocks below.
-            Dim lnk02 As AtomLink
-            Dim lnk03 As AtomLink
+            Dim feedLink As AtomLink
+            Dim entryLink As AtomLink
             Dim AtomObject As AtomEntry03
-            Dim newAtomFeed01 As AtomFeed03 = New AtomFeed03()
+            Dim newAtomFeed As AtomFeed03 = New AtomFeed03()
 
             AtomObject = New AtomEntry03()
-            Dim ifeedTitle As AtomContentConstruct = New AtomContentConstruct("title", txtFeedTitle.Text)
+            Dim feedTitle As AtomContentConstruct = New AtomContentConstruct("title", txtFeedTitle.Text)
 
             '<feed>
-            newAtomFeed01.Title = ifeedTitle
-            lnk02 = New AtomLink()
+            newAtomFeed.Title = feedTitle
+            feedLink = New AtomLink()
             If Not (txtFeedLinkHref.Text.ToUpper.StartsWith("http://".ToUpper) OrElse txtFeedLinkHref.Text.ToUpper.StartsWith("https://".ToUpper)) Then
                 txtFeedLinkHref.Text = "http://" + txtFeedLinkHref.Text
             End If
-            lnk02.HRef = New FeedUri(txtFeedLinkHref.Text)
-            newAtomFeed01.Links.Add(lnk02)
+            feedLink.HRef = New FeedUri(txtFeedLinkHref.Text)
+            newAtomFeed.Links.Add(feedLink)
             If Not (txtFeedId.Text.ToUpper.StartsWith("http://".ToUpper) OrElse txtFeedId.Text.ToUpper.StartsWith("https://".ToUpper)) Then
                 txtFeedId.Text = "http://" + txtFeedId.Text
             End If
-            newAtomFeed01.Id = New FeedUri(txtFeedId.Text)
+            newAtomFeed.Id = New FeedUri(txtFeedId.Text)
             Dim modConstruct As AtomDateConstruct = New AtomDateConstruct()
             ' The date is parsed in the server's current culture. For example, "08/01/2006" is
             ' 1 August under en-US but 8 January under en-GB. Text that cannot be parsed
             ' throws FormatException, which is handled by the general Catch.
-            Dim dt2 As DateTime = Convert.ToDateTime(txtFeedModified.Text, System.Globalization.CultureInfo.CurrentCulture)
-            modConstruct.DateTime = dt2
-            newAtomFeed01.Modified = modConstruct
+            modConstruct.DateTime = Convert.ToDateTime(txtFeedModified.Text, System.Globalization.CultureInfo.CurrentCulture)
+            newAtomFeed.Modified = modConstruct
             Dim atomAuthor As AtomPersonConstruct = New AtomPersonConstruct()
             atomAuthor.Name = txtFeedAuthorName.Text
             ' Version 0.3 takes a single Author. The 1.0 path adds to an Authors collection
             ' instead.
-            newAtomFeed01.Author = atomAuthor
+            newAtomFeed.Author = atomAuthor
 
             Dim ContentElement As AtomContentConstruct = New AtomContentConstruct("title", txtEntryTitle.Text)
             AtomObject.Title = ContentElement
-            lnk03 = New AtomLink()
+            entryLink = New AtomLink()
             If Not (txtEntryLinkHref.Text.ToUpper.StartsWith("http://".ToUpper) OrElse txtEntryLinkHref.Text.ToUpper.StartsWith("https://".ToUpper)) Then
                 txtEntryLinkHref.Text = "http://" + txtEntryLinkHref.Text
             End If
-            lnk03.HRef = New FeedUri(txtEntryLinkHref.Text)
+            entryLink.HRef = New FeedUri(txtEntryLinkHref.Text)
 
-            AtomObject.Links.Add(lnk03)
+            AtomObject.Links.Add(entryLink)
             Dim dtConstruct As AtomDateConstruct = New AtomDateConstruct()
             dtConstruct.DateTime = Convert.ToDateTime(txtEntryModified.Text, System.Globalization.CultureInfo.CurrentCulture)
             AtomObject.Modified = dtConstruct
@@ -182,12 +181,12 @@ Public Class AtomCreate
             Dim edtConstruct As AtomDateConstruct = New AtomDateConstruct("issued", Convert.ToDateTime(txtEntryIssued.Text, System.Globalization.CultureInfo.CurrentCulture))
             AtomObject.Issued = edtConstruct
 
-            newAtomFeed01.Entries.Add(AtomObject)
+            newAtomFeed.Entries.Add(AtomObject)
 
             ' The feed is stored only after every part has been built, so a failure earlier in
             ' the method stores nothing new. Session.Add replaces any feed saved under this
             ' key by an earlier click.
-            Session.Add("AtomFeed", newAtomFeed01)
+            Session.Add("AtomFeed", newAtomFeed)
             lblCreated.Text = stringManager.GetString("strCreated")
             lblCreatedBottom.Text = stringManager.GetString("strCreated")
             hlOpenXML.Text = stringManager.GetString("strClick")
@@ -257,19 +256,19 @@ Public Class AtomCreate
             ' WARNING!!!! YOU MUST CALL LOADLICENSE PRIOR TO CREATING ANY WEB STUFF. FAILURE TO DO SO WILL CAUSE AN EXCEPTION
             License.LoadLicense()
 
-            Dim lnk As AtomLink
-            Dim lnk02 As AtomLink
+            Dim feedLink As AtomLink
+            Dim entryLink As AtomLink
             Dim AtomObject As AtomEntry10
             Dim newAtomFeed As AtomFeed10 = New AtomFeed10()
             AtomObject = New AtomEntry10()
-            Dim ifeedTitle As AtomContentConstruct = New AtomContentConstruct("title", txtFeedTitle.Text)
-            newAtomFeed.Title = ifeedTitle
-            lnk = New AtomLink()
+            Dim feedTitle As AtomContentConstruct = New AtomContentConstruct("title", txtFeedTitle.Text)
+            newAtomFeed.Title = feedTitle
+            feedLink = New AtomLink()
             If Not (txtFeedLinkHref.Text.ToUpper.StartsWith("http://".ToUpper) OrElse txtFeedLinkHref.Text.ToUpper.StartsWith("https://".ToUpper)) Then
                 txtFeedLinkHref.Text = "http://" + txtFeedLinkHref.Text
             End If
-            lnk.HRef = New FeedUri(txtFeedLinkHref.Text)
-            newAtomFeed.Links.Add(lnk)
+            feedLink.HRef = New FeedUri(txtFeedLinkHref.Text)
+            newAtomFeed.Links.Add(feedLink)
             If Not (txtFeedId.Text.ToUpper.StartsWith("http://".ToUpper) OrElse txtFeedId.Text.ToUpper.StartsWith("https://".ToUpper)) Then
                 txtFeedId.Text = "http://" + txtFeedId.Text
             End If
@@ -281,20 +280,20 @@ Public Class AtomCreate
             newAtomFeed.Authors.Add(atomAuthor)
             Dim ContentElement As AtomContentConstruct = New AtomContentConstruct("title", txtEntryTitle.Text)
             AtomObject.Title = ContentElement
-            lnk02 = New AtomLink()
+            entryLink = New AtomLink()
             If Not (txtEntryLinkHref.Text.ToUpper.StartsWith("http://".ToUpper) OrElse txtEntryLinkHref.Text.ToUpper.StartsWith("https://".ToUpper)) Then
                 txtEntryLinkHref.Text = "http://" + txtEntryLinkHref.Text
             End If
-            lnk02.HRef = New FeedUri(txtEntryLinkHref.Text)
-            AtomObject.Links.Add(lnk02)
+            entryLink.HRef = New FeedUri(txtEntryLinkHref.Text)
+            AtomObject.Links.Add(entryLink)
             Dim dtConstruct As AtomDateConstruct = New AtomDateConstruct("updated", Convert.ToDateTime(txtEntryModified.Text, System.Globalization.CultureInfo.CurrentCulture))
             AtomObject.Updated = dtConstruct
             If Not (txtEntryId.Text.ToUpper.StartsWith("http://".ToUpper) OrElse txtEntryId.Text.ToUpper.StartsWith("https://".ToUpper)) Then
                 txtEntryId.Text = "http://" + txtEntryId.Text
             End If
             AtomObject.Id = New FeedUri(txtEntryId.Text)
-            Dim edtConstruct As AtomContentConstruct = New AtomContentConstruct("summary", txtEntrySummary.Text)
-            AtomObject.Summary = edtConstruct
+            Dim summaryConstruct As AtomContentConstruct = New AtomContentConstruct("summary", txtEntrySummary.Text)
+            AtomObject.Summary = summaryConstruct
             newAtomFeed.Entries.Add(AtomObject)
             Session.Add("AtomFeed", newAtomFeed)
             lblCreated.Text = stringManager.GetString("strCreated")

@@ -70,24 +70,24 @@ Public Class AtomFeedAutoDiscovery
                 hlViewError.NavigateUrl = "#"
                 lblError.Text = stringManager.GetString("strUnable")
             End If
-        Catch ex1 As Web20Tools.ExceptionFramework.InvalidLicenseException
+        Catch ex As Web20Tools.ExceptionFramework.InvalidLicenseException
             dgFeeds.Visible = False
             lblMsg.Text = stringManager.GetString("strLicenseException")
             hlViewError.Text = stringManager.GetString("strViewError")
             hlViewError.NavigateUrl = "#"
-            lblError.Text = ex1.Message
-        Catch ex2 As Web20Tools.ExceptionFramework.InvalidLicenseInfoException
+            lblError.Text = ex.Message
+        Catch ex As Web20Tools.ExceptionFramework.InvalidLicenseInfoException
             dgFeeds.Visible = False
             lblMsg.Text = stringManager.GetString("strInvalidLicenseInfo")
             hlViewError.Text = stringManager.GetString("strViewError")
             hlViewError.NavigateUrl = "#"
-            lblError.Text = ex2.Message
-        Catch objException As Exception
+            lblError.Text = ex.Message
+        Catch ex As Exception
             dgFeeds.Visible = False
             lblMsg.Text = String.Format(stringManager.GetString("strNoFeedDiscover"), "ATOM")
             hlViewError.Text = stringManager.GetString("strViewError")
             hlViewError.NavigateUrl = "#"
-            lblError.Text = objException.Message
+            lblError.Text = ex.Message
 
         End Try
         If Not feedInfoCollection Is Nothing Then
@@ -99,14 +99,14 @@ Public Class AtomFeedAutoDiscovery
                 dtDiscoveredFeeds.Columns.Add("FeedType")
                 dtDiscoveredFeeds.Columns.Add("FeedTitle")
                 dtDiscoveredFeeds.Columns.Add("FeedContent")
-                Dim fnFeed As Web20Tools.Feed.Crawler.FeedInfo
+                Dim feedInfo As Web20Tools.Feed.Crawler.FeedInfo
                 Dim drFeed As DataRow
-                For Each fnFeed In feedInfoCollection
+                For Each feedInfo In feedInfoCollection
                     drFeed = dtDiscoveredFeeds.NewRow()
-                    drFeed("FeedUrl") = Server.HtmlEncode(Convert.ToString(fnFeed.FeedUrl))
-                    drFeed("FeedType") = fnFeed.FeedType.ToString.ToUpper
-                    drFeed("FeedTitle") = Server.HtmlEncode(Convert.ToString(fnFeed.FeedTitle))
-                    drFeed("FeedContent") = Server.HtmlEncode(Convert.ToString(fnFeed.FeedContentType))
+                    drFeed("FeedUrl") = Server.HtmlEncode(Convert.ToString(feedInfo.FeedUrl))
+                    drFeed("FeedType") = feedInfo.FeedType.ToString.ToUpper
+                    drFeed("FeedTitle") = Server.HtmlEncode(feedInfo.FeedTitle)
+                    drFeed("FeedContent") = Server.HtmlEncode(feedInfo.FeedContentType)
 
                     dtDiscoveredFeeds.Rows.Add(drFeed)
 

@@ -74,12 +74,12 @@ Public Class AtomFeedDataset : Inherits Page
                 'DataAdapter - Data set for FeedDS
                 Dim objAdapter As New SqlDataAdapter(stringManager.GetString("strFeedQuery"), connection)
                 Dim dsFeed As New DataSet()
-                dsFeed.Locale = System.Globalization.CultureInfo.InvariantCulture()
+                dsFeed.Locale = System.Globalization.CultureInfo.InvariantCulture
                 objAdapter.Fill(dsFeed)
                 ''DataAdapter - Data set for EntryDS
                 objAdapter = New SqlDataAdapter(stringManager.GetString("strEntryQuery"), connection)
                 Dim dsEntry As New DataSet()
-                dsEntry.Locale = System.Globalization.CultureInfo.InvariantCulture()
+                dsEntry.Locale = System.Globalization.CultureInfo.InvariantCulture
                 objAdapter.Fill(dsEntry)
 
                 If (ddlVersions.SelectedItem.Text.Equals("Atom 1.0")) Then
@@ -92,7 +92,6 @@ Public Class AtomFeedDataset : Inherits Page
             hlViewError.NavigateUrl = stringManager.GetString("strBlank")
             lblError.Text = stringManager.GetString("strBlank")
         Catch ex As Web20Tools.ExceptionFramework.InvalidLicenseException
-            Dim licenseException As Web20Tools.ExceptionFramework.InvalidLicenseException = CType(ex, Web20Tools.ExceptionFramework.InvalidLicenseException)
             lblCreated.Text = stringManager.GetString("strBlank")
             lblCreatedBottom.Text = stringManager.GetString("strBlank")
             hlOpenXML.Text = stringManager.GetString("strBlank")
@@ -100,9 +99,8 @@ Public Class AtomFeedDataset : Inherits Page
             lblMsg.Text = stringManager.GetString("strLicenseException")
             hlViewError.Text = stringManager.GetString("strViewError")
             hlViewError.NavigateUrl = "#"
-            lblError.Text = licenseException.Message
+            lblError.Text = ex.Message
         Catch ex As Web20Tools.ExceptionFramework.InvalidLicenseInfoException
-            Dim licenseInfoException As Web20Tools.ExceptionFramework.InvalidLicenseInfoException = CType(ex, Web20Tools.ExceptionFramework.InvalidLicenseInfoException)
             lblCreated.Text = stringManager.GetString("strBlank")
             lblCreatedBottom.Text = stringManager.GetString("strBlank")
             hlOpenXML.Text = stringManager.GetString("strBlank")
@@ -110,7 +108,7 @@ Public Class AtomFeedDataset : Inherits Page
             lblMsg.Text = stringManager.GetString("strInvalidLicenseInfo")
             hlViewError.Text = stringManager.GetString("strViewError")
             hlViewError.NavigateUrl = "#"
-            lblError.Text = licenseInfoException.Message
+            lblError.Text = ex.Message
         Catch ex As Exception
             lblCreated.Text = stringManager.GetString("strBlank")
             lblCreatedBottom.Text = stringManager.GetString("strBlank")
@@ -146,7 +144,7 @@ Public Class AtomFeedDataset : Inherits Page
                 'add the Id
                 Dim uriId As New Web20Tools.Feed.FeedUri(dsFeed.Tables(0).Rows(0).Item("Id").ToString())
                 feed10.Id = uriId
-                System.Math.Min(System.Threading.Interlocked.Increment(counter), counter - 1)
+                counter += 1
             End While
             counter = 0
             While counter < dsEntry.Tables(0).Rows.Count()
@@ -167,7 +165,7 @@ Public Class AtomFeedDataset : Inherits Page
                 'add the Id
                 Dim uriEntryId As New Web20Tools.Feed.FeedUri(dsEntry.Tables(0).Rows(counter).Item("Id").ToString())
                 Entry10.Id = uriEntryId
-                System.Math.Min(System.Threading.Interlocked.Increment(counter), counter - 1)
+                counter += 1
             End While
             Session.Add("AtomFeed", feed10)
             lblCreated.Text = stringManager.GetString("strCreated")
@@ -180,7 +178,6 @@ Public Class AtomFeedDataset : Inherits Page
             hlOpenXMLtop.Target = "_blank"
             lblMsg.Text = stringManager.GetString("strBlank")
         Catch ex As Web20Tools.ExceptionFramework.InvalidLicenseException
-            Dim licenseException As Web20Tools.ExceptionFramework.InvalidLicenseException = CType(ex, Web20Tools.ExceptionFramework.InvalidLicenseException)
             lblCreated.Text = stringManager.GetString("strBlank")
             lblCreatedBottom.Text = stringManager.GetString("strBlank")
             hlOpenXML.Text = stringManager.GetString("strBlank")
@@ -224,7 +221,7 @@ Public Class AtomFeedDataset : Inherits Page
                 'add the Id
                 Dim uriId As New Web20Tools.Feed.FeedUri(dsFeed.Tables(0).Rows(0).Item("Id").ToString())
                 feed03.Id = uriId
-                System.Math.Min(System.Threading.Interlocked.Increment(counter), counter - 1)
+                counter += 1
             End While
             counter = 0
             While counter < dsEntry.Tables(0).Rows.Count()
@@ -252,7 +249,7 @@ Public Class AtomFeedDataset : Inherits Page
                 Dim uriEntryId As New Web20Tools.Feed.FeedUri(dsEntry.Tables(0).Rows(counter).Item("Id").ToString())
                 Entry03.Id = uriEntryId
                 feed03.Entries.Add(Entry03)
-                System.Math.Min(System.Threading.Interlocked.Increment(counter), counter - 1)
+                counter += 1
             End While
             Session.Add("AtomFeed", feed03)
             lblCreated.Text = stringManager.GetString("strCreated")
@@ -265,7 +262,6 @@ Public Class AtomFeedDataset : Inherits Page
             hlOpenXMLtop.Target = "_blank"
             lblMsg.Text = stringManager.GetString("strBlank")
         Catch ex As Web20Tools.ExceptionFramework.InvalidLicenseException
-            Dim licenseException As Web20Tools.ExceptionFramework.InvalidLicenseException = CType(ex, Web20Tools.ExceptionFramework.InvalidLicenseException)
             lblCreated.Text = stringManager.GetString("strBlank")
             lblCreatedBottom.Text = stringManager.GetString("strBlank")
             hlOpenXML.Text = stringManager.GetString("strBlank")

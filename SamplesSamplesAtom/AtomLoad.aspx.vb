@@ -186,18 +186,18 @@ Public Class AtomLoad
         insertDataRow("", "xmlns", "http://purl.org/atom/ns#")
         ' Display Default Namespace '
         If feed03.AdditionalElements.Count > 0 Then
-            Dim additionElements As ScopedElement
-            additionElements = feed03.AdditionalElements.Item(0)
-            insertDataRow("", "xmlns " & additionElements.NamespacePrefix, XMLEncoding(additionElements.NamespaceUri.AbsoluteUri))
+            Dim additionalElement As ScopedElement
+            additionalElement = feed03.AdditionalElements.Item(0)
+            insertDataRow("", "xmlns " & additionalElement.NamespacePrefix, XMLEncoding(additionalElement.NamespaceUri.AbsoluteUri))
         Else
             ' Get the namespace from the Entries if Elements are not added at feed level
             ' based on the assumptions that all the entries have the same element
         For Each entry As AtomEntry03 In feed03.Entries
             If entry.AdditionalElements.Count > 0 Then
-                Dim additionElements As ScopedElement
-                additionElements = entry.AdditionalElements.Item(0)
-                If additionElements.NamespaceUri.AbsoluteUri.Length Then
-                    insertDataRow("", "xmlns " & additionElements.NamespacePrefix, XMLEncoding(additionElements.NamespaceUri.AbsoluteUri))
+                Dim additionalElement As ScopedElement
+                additionalElement = entry.AdditionalElements.Item(0)
+                If additionalElement.NamespaceUri.AbsoluteUri.Length Then
+                    insertDataRow("", "xmlns " & additionalElement.NamespacePrefix, XMLEncoding(additionalElement.NamespaceUri.AbsoluteUri))
                 End If
                 Exit For
             End If
@@ -275,17 +275,17 @@ Public Class AtomLoad
         If feed10.XmlLang <> DefaultValues.Language Then insertDataRow("", "Xml Language", Utility.ParseLanguage(feed10.XmlLang))
 
         If feed10.AdditionalElements.Count > 0 Then
-            Dim additionElements As ScopedElement
-            additionElements = feed10.AdditionalElements.Item(0)
-            insertDataRow("", "xmlns " & additionElements.NamespacePrefix, XMLEncoding(additionElements.NamespaceUri.AbsoluteUri))
+            Dim additionalElement As ScopedElement
+            additionalElement = feed10.AdditionalElements.Item(0)
+            insertDataRow("", "xmlns " & additionalElement.NamespacePrefix, XMLEncoding(additionalElement.NamespaceUri.AbsoluteUri))
         Else
 
             For Each entry As AtomEntry10 In feed10.Entries
                 If entry.AdditionalElements.Count > 0 Then
-                    Dim additionElements As ScopedElement
-                    additionElements = entry.AdditionalElements.Item(0)
-                    If additionElements.NamespaceUri.AbsoluteUri.Length Then
-                        insertDataRow("", "xmlns:" & additionElements.NamespacePrefix, XMLEncoding(additionElements.NamespaceUri.AbsoluteUri))
+                    Dim additionalElement As ScopedElement
+                    additionalElement = entry.AdditionalElements.Item(0)
+                    If additionalElement.NamespaceUri.AbsoluteUri.Length Then
+                        insertDataRow("", "xmlns:" & additionalElement.NamespacePrefix, XMLEncoding(additionalElement.NamespaceUri.AbsoluteUri))
                     End If
                     Exit For
                 End If
@@ -527,23 +527,23 @@ Public Class AtomLoad
 
     Private Sub dgAtomFeed_ItemCreated(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs)
         If (e.Item.ItemType = ListItemType.Item) OrElse (e.Item.ItemType = ListItemType.AlternatingItem) Then
-            DirectCast(e.Item, TableRow).Cells(0).Width = Unit.Percentage(15)
-            DirectCast(e.Item, TableRow).Cells(0).BackColor = Color.Cornsilk
-            DirectCast(e.Item, TableRow).Cells(1).Width = Unit.Percentage(15)
-            DirectCast(e.Item, TableRow).Cells(1).ForeColor = Color.Blue
-            DirectCast(e.Item, TableRow).Cells(2).Width = Unit.Percentage(70)
-            DirectCast(e.Item, TableRow).Cells(2).ForeColor = Color.Red
+            e.Item.Cells(0).Width = Unit.Percentage(15)
+            e.Item.Cells(0).BackColor = Color.Cornsilk
+            e.Item.Cells(1).Width = Unit.Percentage(15)
+            e.Item.Cells(1).ForeColor = Color.Blue
+            e.Item.Cells(2).Width = Unit.Percentage(70)
+            e.Item.Cells(2).ForeColor = Color.Red
         End If
     End Sub
 
     Private Sub dgEntry_ItemCreated(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs)
         If (e.Item.ItemType = ListItemType.Item) OrElse (e.Item.ItemType = ListItemType.AlternatingItem) Then
-            DirectCast(e.Item, TableRow).Cells(0).Width = Unit.Percentage(15)
-            DirectCast(e.Item, TableRow).Cells(0).BackColor = Color.Cornsilk
-            DirectCast(e.Item, TableRow).Cells(1).Width = Unit.Percentage(15)
-            DirectCast(e.Item, TableRow).Cells(1).ForeColor = Color.Blue
-            DirectCast(e.Item, TableRow).Cells(2).Width = Unit.Percentage(70)
-            DirectCast(e.Item, TableRow).Cells(2).ForeColor = Color.Red
+            e.Item.Cells(0).Width = Unit.Percentage(15)
+            e.Item.Cells(0).BackColor = Color.Cornsilk
+            e.Item.Cells(1).Width = Unit.Percentage(15)
+            e.Item.Cells(1).ForeColor = Color.Blue
+            e.Item.Cells(2).Width = Unit.Percentage(70)
+            e.Item.Cells(2).ForeColor = Color.Red
         End If
     End Sub
 
@@ -555,13 +555,13 @@ Public Class AtomLoad
     ' This function replaces the XML entities in the string passed and removes line breaks
     Private Function XMLEncoding(ByVal stitle As String) As String
         Dim sEncodeTitle As StringBuilder = New StringBuilder(stitle)
-        sEncodeTitle.Replace("&apos;", "'").Replace("&quot;", Chr(34)).Replace("&lt;", "<").Replace("&gt;", ">").Replace(Chr(10), "").Replace(Chr(13), "").Replace("&amp;", "&")
+        sEncodeTitle.Replace("&apos;", "'").Replace("&quot;", """").Replace("&lt;", "<").Replace("&gt;", ">").Replace(vbLf, "").Replace(vbCr, "").Replace("&amp;", "&")
         Return sEncodeTitle.ToString.Trim
     End Function
     'This function converts DateTime to string with timezone info as per the Atom Standard 
     Private Function ParseDate(ByVal dtDate As AtomDateConstruct) As String
-        Dim strDate, strWithTimeZone, strTimeZone, strTimeZoneSign As String
-        Dim ifoap As IFormatProvider = CultureInfo.CurrentCulture
+        Dim strDate, strTimeZone, strTimeZoneSign As String
+        Dim formatProvider As IFormatProvider = CultureInfo.CurrentCulture
         strTimeZone = String.Empty
         strTimeZoneSign = String.Empty
         'If the offset is the default offset then Append "Z"
@@ -574,12 +574,10 @@ Public Class AtomLoad
             If strTimeZone.Substring(0, 1).Equals("-") = True Then strTimeZoneSign = String.Empty
         End If
 
-        strDate = dtDate.DateTime.ToString("s", ifoap)
+        strDate = dtDate.DateTime.ToString("s", formatProvider)
 
         'format final string
-        strWithTimeZone = String.Format(ifoap, "{0}{1}{2}", strDate, strTimeZoneSign, strTimeZone)
-
-        Return strWithTimeZone
+        Return String.Format(formatProvider, "{0}{1}{2}", strDate, strTimeZoneSign, strTimeZone)
     End Function
 
     Private Sub insertDataRow(ByVal strTag As String, ByVal strAttribute As String, ByVal strValue As String)

@@ -72,12 +72,12 @@ Public Class AtomProtected
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         If Not IsPostBack Then
             fillURLs()
-            CType(rdSelectUrl, CheckBox).Checked = True
+            rdSelectUrl.Checked = True
             lblFeed.Text = String.Empty
             lblEntry.Text = String.Empty
-            CType(rdSelectUrl, WebControls.WebControl).Attributes.Add("OnClick", "return EnableDisableURLControls();")
-            CType(rdEnterUrl, WebControls.WebControl).Attributes.Add("OnClick", "return EnableDisableURLControls();")
-            CType(hlViewError, WebControls.WebControl).Attributes.Add("OnClick", "return ShowError();")
+            rdSelectUrl.Attributes.Add("OnClick", "return EnableDisableURLControls();")
+            rdEnterUrl.Attributes.Add("OnClick", "return EnableDisableURLControls();")
+            hlViewError.Attributes.Add("OnClick", "return ShowError();")
         End If
     End Sub
 
@@ -89,7 +89,7 @@ Public Class AtomProtected
         Dim loadedFeed As AtomFeed = Nothing
         Try
             License.LoadLicense()
-            If CType(rdSelectUrl, CheckBox).Checked Then
+            If rdSelectUrl.Checked Then
                 loadedFeed = AtomFeed.Load(ddlUrl.SelectedValue, "feedreader", "<password>")
                 ddlUrl.Enabled = True
                 txtUrl.Enabled = False
@@ -98,7 +98,7 @@ Public Class AtomProtected
                 If Not txtUrl.Text.ToUpper.StartsWith("http://".ToUpper) AndAlso Not txtUrl.Text.ToUpper.StartsWith("https://".ToUpper) Then
                     txtUrl.Text = "http://" & txtUrl.Text
                 End If
-                If CType(rdEnterUrl, CheckBox).Checked Then
+                If rdEnterUrl.Checked Then
                     If txtUserName.Text.Length = 0 OrElse txtPassword.Text.Length = 0 Then
                         loadedFeed = AtomFeed.Load(txtUrl.Text)
                     Else
@@ -669,8 +669,7 @@ Public Class AtomProtected
                     If fsource.Title.Length <> 0 Then
                         insertDataRow("", "Title", XMLEncoding(fsource.Title))
                     End If
-                    Dim dtDate As Date = fsource.Updated.DateTime
-                    If dtDate.ToString IsNot Nothing Then
+                    If fsource.Updated.DateTime.ToString IsNot Nothing Then
                         insertDataRow("", "Updated", ParseDate(fsource.Updated))
                     End If
                 Next
@@ -700,23 +699,23 @@ Public Class AtomProtected
 
     Private Sub dgAtomFeed_ItemCreated(ByVal sender As Object, ByVal e As DataGridItemEventArgs) Handles dgAtomFeed.ItemCreated
         If e.Item.ItemType = ListItemType.Item OrElse e.Item.ItemType = ListItemType.AlternatingItem Then
-            CType(CType(e.Item, TableRow).Cells(0), WebControl).Width = Unit.Percentage(15)
-            CType(CType(e.Item, TableRow).Cells(0), WebControl).BackColor = Color.Cornsilk
-            CType(CType(e.Item, TableRow).Cells(1), WebControl).Width = Unit.Percentage(15)
-            CType(CType(e.Item, TableRow).Cells(1), WebControl).ForeColor = Color.Blue
-            CType(CType(e.Item, TableRow).Cells(2), WebControl).Width = Unit.Percentage(70)
-            CType(CType(e.Item, TableRow).Cells(2), WebControl).ForeColor = Color.Red
+            e.Item.Cells(0).Width = Unit.Percentage(15)
+            e.Item.Cells(0).BackColor = Color.Cornsilk
+            e.Item.Cells(1).Width = Unit.Percentage(15)
+            e.Item.Cells(1).ForeColor = Color.Blue
+            e.Item.Cells(2).Width = Unit.Percentage(70)
+            e.Item.Cells(2).ForeColor = Color.Red
         End If
     End Sub
 
     Private Sub dgEntry_ItemCreated(ByVal sender As Object, ByVal e As DataGridItemEventArgs) Handles dgEntry.ItemCreated
         If e.Item.ItemType = ListItemType.Item OrElse e.Item.ItemType = ListItemType.AlternatingItem Then
-            CType(CType(e.Item, TableRow).Cells(0), WebControl).Width = Unit.Percentage(15)
-            CType(CType(e.Item, TableRow).Cells(0), WebControl).BackColor = Color.Cornsilk
-            CType(CType(e.Item, TableRow).Cells(1), WebControl).Width = Unit.Percentage(15)
-            CType(CType(e.Item, TableRow).Cells(1), WebControl).ForeColor = Color.Blue
-            CType(CType(e.Item, TableRow).Cells(2), WebControl).Width = Unit.Percentage(70)
-            CType(CType(e.Item, TableRow).Cells(2), WebControl).ForeColor = Color.Red
+            e.Item.Cells(0).Width = Unit.Percentage(15)
+            e.Item.Cells(0).BackColor = Color.Cornsilk
+            e.Item.Cells(1).Width = Unit.Percentage(15)
+            e.Item.Cells(1).ForeColor = Color.Blue
+            e.Item.Cells(2).Width = Unit.Percentage(70)
+            e.Item.Cells(2).ForeColor = Color.Red
         End If
     End Sub
 
@@ -727,21 +726,19 @@ Public Class AtomProtected
     Private Function ParseDate(ByVal dtDate As AtomDateConstruct) As String
         Dim strDate As String
         Dim formatProvider As IFormatProvider = CultureInfo.CurrentCulture
-        Dim strFormatted As String
-        Dim strVal As String = String.Empty
-        Dim strAdd As String = String.Empty
+        Dim strUtcOffset As String = String.Empty
+        Dim strSign As String = String.Empty
         If TimeSpan.Compare(dtDate.UtcOffset, DefaultValues.UtcOffset) = 0 Then
-            strVal = "Z"
+            strUtcOffset = "Z"
         Else
-            strVal = dtDate.UtcOffset.ToString.Substring(0, dtDate.UtcOffset.ToString.Length - 3)
-            strAdd = "+"
-            If strVal.Substring(0, 1).Equals("-") Then
-                strAdd = String.Empty
+            strUtcOffset = dtDate.UtcOffset.ToString.Substring(0, dtDate.UtcOffset.ToString.Length - 3)
+            strSign = "+"
+            If strUtcOffset.Substring(0, 1).Equals("-") Then
+                strSign = String.Empty
             End If
         End If
         strDate = dtDate.DateTime.ToString("s", formatProvider)
-        strFormatted = String.Format(formatProvider, "{0}{1}{2}", strDate, strAdd, strVal)
-        Return strFormatted
+        Return String.Format(formatProvider, "{0}{1}{2}", strDate, strSign, strUtcOffset)
     End Function
 
     Private Sub insertDataRow(ByVal strTag As String, ByVal strAttribute As String, ByVal strValue As String)

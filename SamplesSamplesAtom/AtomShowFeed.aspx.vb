@@ -12,24 +12,22 @@ Public Class AtomShowFeed
             Try
                 Dim feed As AtomFeed = CType(Session("AtomFeed"), AtomFeed)
 
-                Select Case feed.[GetType]().Name
+                Select Case feed.GetType().Name
                     Case "AtomFeed10"
                         Dim feed10 As AtomFeed10 = feed
                         feed10.Save(Response.OutputStream)
-                        Exit Select
 
                     Case "AtomFeed03"
                         Dim feed03 As AtomFeed03 = feed
                         feed03.Save(Response.OutputStream)
-                        Exit Select
                 End Select
             Catch ex As Exception
-                Response.Write(ex.Message.ToString)
+                Response.Write(ex.Message)
             End Try
         End If
     End Sub
     Protected Overrides Sub OnInit(ByVal e As EventArgs)
-        'CODEGEN: This call is required by the ASProvider Web Form Designer.
+        'CODEGEN: This call is required by the ASP.NET Web Form Designer.
         InitializeComponent()
         MyBase.OnInit(e)
     End Sub

@@ -23,20 +23,18 @@ Public Class AtomShowStream
                     Case AtomVersion.Atom03, AtomVersion.AtomDraft0201
                         Dim feed03 As AtomFeed03 = feed
                         feed03.Save(Response.OutputStream)
-                        Exit Select
 
                     Case AtomVersion.Atom10
                         Dim feed10 As AtomFeed10 = feed
                         feed10.Save(Response.OutputStream)
-                        Exit Select
                 End Select
             Catch ex As Exception
-                Response.Write(ex.Message.ToString)
+                Response.Write(ex.Message)
             End Try
         End If
     End Sub
     Protected Overrides Sub OnInit(ByVal e As EventArgs)
-        'CODEGEN: This call is required by the ASProvider Web Form Designer.
+        'CODEGEN: This call is required by the ASP.NET Web Form Designer.
         InitializeComponent()
         MyBase.OnInit(e)
     End Sub

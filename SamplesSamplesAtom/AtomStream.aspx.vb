@@ -41,7 +41,7 @@ Public Class AtomStream
 
     End Sub
     Protected Overrides Sub OnInit(ByVal e As EventArgs)
-        'CODEGEN: This call is required by the ASProvider Web Form Designer.
+        'CODEGEN: This call is required by the ASP.NET Web Form Designer.
         InitializeComponent()
         MyBase.OnInit(e)
     End Sub
